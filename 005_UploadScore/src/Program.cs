@@ -1,0 +1,61 @@
+using System;
+using System.Windows.Forms;
+using DbConBuilder;
+using System.Data.OleDb;
+using System.Data.Common;
+
+namespace UploadScore
+{
+    static class Program
+    {
+        /// <summary>
+        /// 應用程式的主要進入點。
+        /// </summary>
+        [STAThread]
+        static void Main(string[] args)
+        {
+            try
+            {
+                // The whole result arrives as one comma-separated argument; a missing argument or
+                // fewer than thirteen fields throws and ends in the message box.
+                string processargs = args[0];
+                string[] spiltargs = processargs.Split(',');
+                // Field order is fixed: ID, name, seat, paper, three score and error pairs, mode,
+                // time, computer.
+                ExamArgs.UserID = spiltargs[0];
+                ExamArgs.UserName = spiltargs[1];
+                ExamArgs.ExamIndexSeatNo = spiltargs[2];
+                ExamArgs.ExamPaperNo = spiltargs[3];
+                ExamArgs.Score1 = spiltargs[4];
+                ExamArgs.Err1 = spiltargs[5];
+                ExamArgs.Score2 = spiltargs[6];
+                ExamArgs.Err2 = spiltargs[7];
+                ExamArgs.Score3 = spiltargs[8];
+                ExamArgs.Err3 = spiltargs[9];
+                ExamArgs.keyinMode = spiltargs[10];
+                ExamArgs.ExamDateTime = spiltargs[11];
+                ExamArgs.ComputerName = spiltargs[12];
+                ExamArgs.TestRates = "0.5";
+                //取目前伺服器IP
+                DbConnectionStringBuilder builder = AccessDbConBuilder.GetBuilderWithPassword("Microsoft.ACE.OLEDB.12.0", "<db-password>", AppDomain.CurrentDomain.BaseDirectory + "Csfkeyin.mdb");
+                OleDbConnection cn = new OleDbConnection(builder.ConnectionString);
+                OleDbCommand cm = new OleDbCommand("SELECT TOP 1 HostName FROM TeacherSet", cn);
+                cn.Open();
+                // The first HostName row becomes the server address; an empty table yields null
+                // here.
+                string HostIP = (string)cm.ExecuteScalar();
+                ExamArgs.ServerIP = HostIP;
+                cn.Close();
+                //執行服務
+                Application.EnableVisualStyles();
+                Application.SetCompatibleTextRenderingDefault(false);
+                // The form runs only after ExamArgs is fully filled, including ServerIP.
+                Application.Run(new ShowUploadProcess());
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(ex.ToString());
+            }
+        }
+    }
+}
