@@ -70,7 +70,7 @@ Partial Public Class score_new
 
                 End If
 
-                If check_is_blank(s) = False Then
+                If check_blank(s) = False Then
 
 
                 End If
@@ -95,7 +95,7 @@ Partial Public Class score_new
                     ar("line_errors") += 1
 
                 End If
-                If check_is_blank(row(0).Item("words")) Then
+                If check_blank(row(0).Item("words")) Then
                     ' Four blanks deduct 3 strikes.
                     ar("get_strikes") -= row(0).Item("words").ToString.Length - 1
                 End If
@@ -119,7 +119,7 @@ Partial Public Class score_new
                 Dim w As String
                 ' The student line must have at least five characters here.
                 w = sr("line_words").ToString.Substring(0, 5)
-                If check_is_blank(w) = False Then
+                If check_blank(w) = False Then
 
                     If w.StartsWith(" ") Then
 

@@ -146,7 +146,7 @@ Partial Public Class score_new
 
     '(考生單字, 標準單字, 開始搜尋index) return 考生單字的 index
     Function get_student_word3(ByVal sr() As DataRow, ByVal str As String, ByVal start As Integer) As Integer
-        If check_is_blank(sr(0).Item("words").ToString) Then
+        If check_blank(sr(0).Item("words").ToString) Then
             Return 0
         End If
         Return -1

@@ -156,7 +156,7 @@ Public Class score_Num
 
     ''' <summary>
     ''' A TestNo below 3 scores only that test. Otherwise tests 1 and 2 are scored in turn, each
-    ''' only if its NTest-n file exists in the save path.
+    ''' only if its NTEST-n file exists in the save path.
     ''' </summary>
     Public Sub ex_score()
         Dim answer_datas As String
@@ -167,7 +167,7 @@ Public Class score_Num
         '如果只測驗一次，考回答檔案
         If ExamArgs.TestNo < 3 Then '排除重複回答
             answer_datas = get_answer(ExamArgs.ExamPaperFilePath & ExamArgs.ExamPaperNo & ".lib", ExamArgs.TestNo)
-            Dim spath As String = ExamArgs.SaveExamFilePath & "NTest-" & ExamArgs.TestNo
+            Dim spath As String = ExamArgs.SaveExamFilePath & "NTEST-" & ExamArgs.TestNo
             If System.IO.File.Exists(spath) Then
                 write_to_table(answer_datas, ExamArgs.TestNo)
                 compoare_word()
@@ -177,7 +177,7 @@ Public Class score_Num
             For n = 1 To 2 Step 1
 
                 answer_datas = get_answer(ExamArgs.ExamPaperFilePath & ExamArgs.ExamPaperNo & ".lib", n)
-                Dim spath As String = ExamArgs.SaveExamFilePath & "NTest-" & n
+                Dim spath As String = ExamArgs.SaveExamFilePath & "NTEST-" & n
                 If System.IO.File.Exists(spath) Then
                     Student_datas = get_Student(spath)
                     write_to_table(answer_datas, n)
@@ -723,6 +723,7 @@ Public Class score_Num
         ' character and is parsed as the group number. The remaining fields become entries
         ' numbered from 1, so a line with a group field and two entries adds rows (group, 1) and
         ' (group, 2).
+        dtCompare.Rows.Clear() ' each test is compared on its own entries (TestNo 3 scores both in turn)
         Dim ans_line() As String = answer_data.Trim.Split(vbCr)
         Dim t_item As Integer = 0
         For i As Integer = 0 To ans_line.Length - 1 Step 1

@@ -82,7 +82,7 @@ namespace UploadScore
                     // with no extension, is kept. Other seats' screens are skipped.
                     if (file.Contains(ExamArgs.ExamPaperNo.Substring(0, 1) + "SCR"))
                     {
-                        if (file.Substring(file.LastIndexOf("\\") + 1) == ExamArgs.ExamPaperNo.Substring(0, 1) + "SCR" + ExamArgs.ExamIndexSeatNo)
+                        if (Path.GetFileName(file) == ExamArgs.ExamPaperNo.Substring(0, 1) + "SCR" + ExamArgs.ExamIndexSeatNo)
                         {
                             this.fileslist.Add(file);
                         }
@@ -293,7 +293,7 @@ namespace UploadScore
                                 // Chunk count rounds up, so a 2500-byte archive gives scount =
                                 // ceil(2500 / 1023) = 3 and remainder = 2500 % 1023 = 454; chunks
                                 // start at offsets 0, 1023 and 2046, and the last one carries 454
-                                // bytes.
+                                // bytes; an exact multiple of 1023 ends with a full chunk.
                                 double dcount = Math.Ceiling(state.filebytes.Length / Convert.ToDouble(state.BufferSize));
                                 // The literal 1023 matches BufferSize; both must stay equal or the
                                 // last-chunk length will not match the chunk offsets.
@@ -316,7 +316,7 @@ namespace UploadScore
                                         {
                                             if (state.remainder == 0)
                                             {
-                                                break;
+                                                state.remainder = state.BufferSize;
                                             }
                                             byte[] rmaindata = new byte[state.remainder];
                                             System.Array.Copy(state.filebytes, state.index * state.BufferSize, rmaindata, 0, state.remainder);
