@@ -176,7 +176,7 @@ namespace KeyinWindow
                                         // entry screen.
                                         case "4":
                                             {
-                                                Views.OffLineScore SingleScore = new Views.OffLineScore();
+                                                CommonForm.OffLineScore SingleScore = new CommonForm.OffLineScore();
                                                 SingleScore.ShowDialog();
                                             }
                                             break;
@@ -212,7 +212,7 @@ namespace KeyinWindow
 
                                         case "4":
                                             {
-                                                Views.OffLineScore SingleScore = new Views.OffLineScore();
+                                                CommonForm.OffLineScore SingleScore = new CommonForm.OffLineScore();
                                                 SingleScore.ShowDialog();
                                             }
                                             break;
@@ -223,7 +223,7 @@ namespace KeyinWindow
                             // Soft version 5 opens KeyinMain whatever the window mode is.
                             case "5":
                                 {
-                                    Views.KeyinMain Main = new Views.KeyinMain();
+                                    CommonForm.BasicDataInput Main = new CommonForm.BasicDataInput();
                                     Main.ShowDialog();
                                 }
                                 break;
@@ -242,14 +242,14 @@ namespace KeyinWindow
                                         {
                                             case "1":
                                                 {
-                                                    Views.Jpn.Jpn_Single single = new Views.Jpn.Jpn_Single();
+                                                    JPN.JPN_ExamForm single = new JPN.JPN_ExamForm();
                                                     single.ShowDialog();
                                                 }
                                                 break;
 
                                             case "2":
                                                 {
-                                                    Views.Jpn.Jpn_Double duleCHN = new Views.Jpn.Jpn_Double();
+                                                    JPN.JPN_ExamForm duleCHN = new JPN.JPN_ExamForm();
                                                     duleCHN.ShowDialog();
                                                 }
                                                 break;
@@ -263,7 +263,7 @@ namespace KeyinWindow
 
                                             case "4":
                                                 {
-                                                    Views.OffLineScore SingleScore = new Views.OffLineScore();
+                                                    CommonForm.OffLineScore SingleScore = new CommonForm.OffLineScore();
                                                     SingleScore.ShowDialog();
                                                 }
                                                 break;
@@ -277,14 +277,14 @@ namespace KeyinWindow
                                         {
                                             case "1":
                                                 {
-                                                    Views.Jpn.Jpn_Single single = new Views.Jpn.Jpn_Single();
+                                                    JPN.JPN_ExamForm single = new JPN.JPN_ExamForm();
                                                     single.ShowDialog();
                                                 }
                                                 break;
 
                                             case "2":
                                                 {
-                                                    Views.Jpn.Jpn_Double duleCHN = new Views.Jpn.Jpn_Double();
+                                                    JPN.JPN_ExamForm duleCHN = new JPN.JPN_ExamForm();
                                                     duleCHN.ShowDialog();
                                                 }
                                                 break;
@@ -298,7 +298,7 @@ namespace KeyinWindow
 
                                             case "4":
                                                 {
-                                                    Views.OffLineScore SingleScore = new Views.OffLineScore();
+                                                    CommonForm.OffLineScore SingleScore = new CommonForm.OffLineScore();
                                                     SingleScore.ShowDialog();
                                                 }
                                                 break;
@@ -308,7 +308,7 @@ namespace KeyinWindow
 
                                 case "5":
                                     {
-                                        Views.KeyinMain Main = new Views.KeyinMain();
+                                        CommonForm.BasicDataInput Main = new CommonForm.BasicDataInput();
                                         Main.ShowDialog();
                                     }
                                     break;
@@ -327,14 +327,14 @@ namespace KeyinWindow
                                         {
                                             case "1":
                                                 {
-                                                    Views.Eng.Eng_Single single = new Views.Eng.Eng_Single();
+                                                    ENG.ENG_ExamForm single = new ENG.ENG_ExamForm();
                                                     single.ShowDialog();
                                                 }
                                                 break;
 
                                             case "2":
                                                 {
-                                                    Views.Eng.Eng_Double duleENG = new Views.Eng.Eng_Double();
+                                                    ENG.ENG_ExamForm duleENG = new ENG.ENG_ExamForm();
                                                     duleENG.ShowDialog();
                                                 }
                                                 break;
@@ -348,7 +348,7 @@ namespace KeyinWindow
 
                                             case "4":
                                                 {
-                                                    Views.OffLineScore SingleScore = new Views.OffLineScore();
+                                                    CommonForm.OffLineScore SingleScore = new CommonForm.OffLineScore();
                                                     SingleScore.ShowDialog();
                                                 }
                                                 break;
@@ -362,14 +362,14 @@ namespace KeyinWindow
                                         {
                                             case "1":
                                                 {
-                                                    Views.Eng.Eng_Single single = new Views.Eng.Eng_Single();
+                                                    ENG.ENG_ExamForm single = new ENG.ENG_ExamForm();
                                                     single.ShowDialog();
                                                 }
                                                 break;
 
                                             case "2":
                                                 {
-                                                    Views.Eng.Eng_Double duleENG = new Views.Eng.Eng_Double();
+                                                    ENG.ENG_ExamForm duleENG = new ENG.ENG_ExamForm();
                                                     duleENG.ShowDialog();
                                                 }
                                                 break;
@@ -383,7 +383,7 @@ namespace KeyinWindow
 
                                             case "4":
                                                 {
-                                                    Views.OffLineScore SingleScore = new Views.OffLineScore();
+                                                    CommonForm.OffLineScore SingleScore = new CommonForm.OffLineScore();
                                                     SingleScore.ShowDialog();
                                                 }
                                                 break;
@@ -393,7 +393,7 @@ namespace KeyinWindow
 
                                 case "5":
                                     {
-                                        Views.KeyinMain Main = new Views.KeyinMain();
+                                        CommonForm.BasicDataInput Main = new CommonForm.BasicDataInput();
                                         Main.ShowDialog();
                                     }
                                     break;
@@ -423,7 +423,7 @@ namespace KeyinWindow
 
                                             case "4":
                                                 {
-                                                    Views.OffLineScore SingleScore = new Views.OffLineScore();
+                                                    CommonForm.OffLineScore SingleScore = new CommonForm.OffLineScore();
                                                     SingleScore.ShowDialog();
                                                 }
                                                 break;
@@ -446,7 +446,7 @@ namespace KeyinWindow
 
                                             case "4":
                                                 {
-                                                    Views.OffLineScore SingleScore = new Views.OffLineScore();
+                                                    CommonForm.OffLineScore SingleScore = new CommonForm.OffLineScore();
                                                     SingleScore.ShowDialog();
                                                 }
                                                 break;
@@ -456,7 +456,7 @@ namespace KeyinWindow
 
                                 case "5":
                                     {
-                                        Views.KeyinMain Main = new Views.KeyinMain();
+                                        CommonForm.BasicDataInput Main = new CommonForm.BasicDataInput();
                                         Main.ShowDialog();
                                     }
                                     break;
@@ -464,6 +464,8 @@ namespace KeyinWindow
                         }
                         break;
                 }
+                // A Windows Forms screen opens no WPF window, so nothing else ends the application.
+                Application.Current.Shutdown();
             }
             catch (Exception ex)
             {

@@ -118,7 +118,16 @@ namespace KeyinWindow.CHN
             if (e.KeyCode == Keys.Tab)
             {
                 TextBox ExamArea = sender as TextBox;
-                this.ChangeControllState(ExamArea.Handle, e);
+                try
+                {
+                    this.ChangeControllState(ExamArea.Handle, e);
+                }
+                catch (TypeLoadException)
+                {
+                    // Mono's Windows Forms has no ImeContext and no IME: two half-width spaces.
+                    this.txt_examArea.SelectedText = "  ";
+                    e.SuppressKeyPress = true;
+                }
             }
             string punctuation = "";
             if (e.KeyCode == Keys.Oemcomma && e.Control)

@@ -205,7 +205,7 @@ namespace KeyinWindow.CommonForm
                 // Keeps four characters starting at offset 4 of the bare file name, so
                 // "CHN-0123.LIB" lists as "0123". This depends on a three-letter mode plus a dash
                 // in front of the number.
-                cbo_examPaperNolist.Items.Add(sexamfilename.Substring(sexamfilename.LastIndexOf(@"\") + 1).Substring(4, 4));
+                cbo_examPaperNolist.Items.Add(Path.GetFileName(sexamfilename).Substring(4, 4));
             }
         }
         #endregion
@@ -362,8 +362,8 @@ namespace KeyinWindow.CommonForm
                     else
                     {
                         // The mode text and the four digits make up the file name, so "CHN" and
-                        // "0123" give "CHN-0123.lib".
-                        string sExamPaperPath = ExamArgs.ExamPaperLibPath + this.txt_examMode.Text + "-" + c.Text.Trim() + ".lib";
+                        // "0123" give "CHN-0123.LIB".
+                        string sExamPaperPath = ExamArgs.ExamPaperLibPath + this.txt_examMode.Text + "-" + c.Text.Trim() + ".LIB";
                         if (File.Exists(sExamPaperPath))
                         {
                             // ExamPaperNo keeps the mode prefix, for example "CHN-0123". This is
@@ -444,14 +444,14 @@ namespace KeyinWindow.CommonForm
                     txt_message.Text = "點按下列按鈕進行測驗！";
                     // MaxLength is 1, so a typed letter is expanded to "D:\". Setting Text raises
                     // TextChanged once more with the full name.
-                    if (path.Length == 1)
+                    if (path.Length == 1 && path != dinfo.Name)
                     {
                         this.cbo_saveDisklist.Text = path + @":\";
                     }
                 }
                 else
                 {
-                    if (path.Length == 1)
+                    if (path.Length == 1 && path != dinfo.Name)
                     {
                         this.cbo_saveDisklist.Text = path + @":\";
                     }

@@ -65,7 +65,7 @@ namespace KeyinWindow.CommonForm
                     ExamArgs.SeatNo = lb_indexSeatNo.Text.Substring(2, 2);
                     ExamArgs.ExamPaperNo = lb_examPaperNo.Text;
                     //判斷試卷是否存在
-                    if (!File.Exists(ExamArgs.ExamPaperLibPath + ExamArgs.ExamPaperNo + ".lib"))
+                    if (!File.Exists(ExamArgs.ExamPaperLibPath + ExamArgs.ExamPaperNo + ".LIB"))
                     {
                         MessageBox.Show("找不到試卷" + ExamArgs.ExamPaperNo + "檔案(lib)，離線評分無法評分！", "File not exist！");
                         CommonFunction.WriteLogFile("找不到試卷" + ExamArgs.ExamPaperNo + "檔案(lib)，離線評分無法評分！結束程式");

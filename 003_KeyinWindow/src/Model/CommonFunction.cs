@@ -40,6 +40,15 @@ namespace KeyinWindow.Model
         }
 
         /// <summary>
+        /// 變更登入狀態：the name and seat just entered are now the logged-in practice user.
+        /// </summary>
+        public static void ChangeLoginStatus()
+        {
+            ExamArgs.IsLogin = true;
+            WriteLogFile("登入：姓名=" + ExamArgs.UserName + " 座號=" + ExamArgs.SeatNo);
+        }
+
+        /// <summary>
         /// 取得系統設定檔資料
         /// </summary>
         public static void GetSystemSet()
@@ -409,7 +418,7 @@ namespace KeyinWindow.Model
                 // "SCR" + ExamIndex + SeatNo. In test 1 they are skipped.
                 if (file.Contains(ExamArgs.ExamPaperNo.Substring(0, 1) + "SCR"))
                 {
-                    if (ExamArgs.TestNo == "2" && file.Substring(file.LastIndexOf(@"\") + 1) == ExamArgs.ExamPaperNo.Substring(0, 1) + "SCR" + ExamArgs.ExamIndex + ExamArgs.SeatNo)
+                    if (ExamArgs.TestNo == "2" && Path.GetFileName(file) == ExamArgs.ExamPaperNo.Substring(0, 1) + "SCR" + ExamArgs.ExamIndex + ExamArgs.SeatNo)
                     {
                         // backupCatory is concatenated directly, so it must end with a path
                         // separator.

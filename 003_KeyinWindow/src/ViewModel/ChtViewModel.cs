@@ -786,7 +786,7 @@ namespace KeyinWindow.ViewModel {
         /// <summary>
         /// End button函数实现
         /// </summary>
-        private void EndExamEvent() {
+        protected override void EndExamEvent() {
 
             StreamWriter sw = null;
 
@@ -822,7 +822,7 @@ namespace KeyinWindow.ViewModel {
                                 StartScore();
                                 break;
                             case "4":
-                                Views.OffLineScore OffLineScoreWin = new Views.OffLineScore();
+                                CommonForm.OffLineScore OffLineScoreWin = new CommonForm.OffLineScore();
                                 OffLineScoreWin.ShowDialog();
                                 break;
                             default:
@@ -876,8 +876,8 @@ namespace KeyinWindow.ViewModel {
                     case "0":
                     case "2":
                     case "1":
-                        Views.Cht.Cht_FullScoreResult cht_Full_ScoreResult_Win = new Views.Cht.Cht_FullScoreResult();
-                        cht_Full_ScoreResult_Win.Show();
+                        CHN.CHN_ScoreResult cht_Full_ScoreResult_Win = new CHN.CHN_ScoreResult();
+                        cht_Full_ScoreResult_Win.ShowDialog();
                         string promptStr = CommonFunction.CheckTrainScore();
                         if (promptStr != string.Empty) {
                             MessageBox.Show(promptStr, "CSF中文輸入練習系統");
@@ -892,7 +892,7 @@ namespace KeyinWindow.ViewModel {
                                 win.Owner.Topmost = true;
                                 CommonFunction.ExecuteUploadScore();
                             }
-                            CommonFunction.ShowConfirmScoreResult(System.Windows.Visibility.Hidden);
+                            CommonFunction.ShowConfirmScoreResult(false, null);
                         }
                         break;
                     default:

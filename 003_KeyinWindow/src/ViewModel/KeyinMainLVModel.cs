@@ -13,9 +13,10 @@ using System.Windows.Input;
 using EncryptDecrypt;
 using GalaSoft.MvvmLight.Command;
 using KeyinWindow.Model;
-using KeyinWindow.Views.Eng;
-using KeyinWindow.Views.Jpn;
-using KeyinWindow.Views.Num;
+using KeyinWindow.ENG;
+using KeyinWindow.JPN;
+using KeyinWindow.NUM;
+using KeyinWindow.JPN.Model;
 
 namespace KeyinWindow.ViewModel
 {
@@ -1030,13 +1031,13 @@ namespace KeyinWindow.ViewModel
                         new Views.Cht.Cht_Exam() { Owner = win }.ShowDialog();
                         break;
                     case "JPN":
-                        new Views.Jpn.Jpn_Exam() { Owner = win }.ShowDialog();
+                        new JPN_ExamForm().ShowDialog();
                         break;
                     case "NUM":
-                        new Views.Num.Num_Exam() { Owner = win }.ShowDialog();
+                        new NUM_ExamForm().ShowDialog();
                         break;
                     case "ENG":
-                        new Views.Eng.Eng_Exam() { Owner = win }.ShowDialog();
+                        new ENG_ExamForm().ShowDialog();
                         break;
                 }
             }

@@ -1,0 +1,15 @@
+namespace KeyinWindow.Model
+{
+    /// <summary>
+    /// 試卷內容：one decoded display line of the paper.
+    /// </summary>
+    public class ExamPaperLineContent
+    {
+        public ExamPaperLineContent(string text)
+        {
+            this.text = text;
+        }
+
+        public string text { get; set; }
+    }
+}

@@ -1,0 +1,15 @@
+namespace KeyinWindow.Model
+{
+    /// <summary>
+    /// 練習時間選項：one entry of the practice time list, in minutes.
+    /// </summary>
+    public class SelectTotalExamTimeDataItem
+    {
+        public SelectTotalExamTimeDataItem(int min)
+        {
+            this.min = min;
+        }
+
+        public int min { get; set; }
+    }
+}

@@ -1,0 +1,13 @@
+namespace KeyinWindow.Views.Cht
+{
+    /// <summary>
+    /// 中文輸入單視窗 (window mode 1): one typing area; the paper is read from paper. ChtViewModel runs it.
+    /// </summary>
+    public partial class Cht_Single : System.Windows.Window
+    {
+        public Cht_Single()
+        {
+            InitializeComponent();
+        }
+    }
+}
