@@ -117,7 +117,7 @@ Partial Public Class score_new
             Return -1
         End If
 
-        If start > 0 AndAlso ((sr(start - 1).Item("word_compare").ToString = "0") Or (sr(start - 1).Item("word_compare").ToString = "101")) And sr(start - 1).Item("words").ToString.ToLower = str.ToLower Then
+        If start > 0 AndAlso ((sr(start - 1).Item("word_compare").ToString = "0") Or (sr(start - 1).Item("word_compare").ToString = "101")) AndAlso sr(start - 1).Item("words").ToString.ToLower = str.ToLower Then
             Return start - 1
         End If
 

@@ -2,13 +2,18 @@ Partial Public Class score_new
 
     ''' <summary>
     ''' Student words of line stu_line that the comparison linked to no answer word (word_compare 0)
-    ''' are extra words: each one that is not blank is starred and marked 101.
+    ''' are extra words: each one that is not blank is starred and marked 101, and the answer word
+    ''' tied to it through stu_line_number and words_number loses its missing mark, so that a wrong
+    ''' word is one error.
     ''' </summary>
     Sub check_student_word_compare0(ByVal p As Integer, ByVal stu_line As String)
         For Each sw As DataRow In dtStudentWords.Select("word_compare=0 and line_number=" & stu_line & " and ex_num=" & p)
             If Not check_blank(sw("words").ToString) Then
                 sw("word_compare") = 101
                 sw("b_line") = "*"
+                For Each aw As DataRow In dtAnswerWords.Select("stu_line_number=" & stu_line & " and words_number=" & sw("words_number") & " and ex_num=" & p)
+                    aw("a_line") = ""
+                Next
             End If
         Next
     End Sub

@@ -596,20 +596,23 @@ Public Class score_Num
                 '練習測驗和正式考試
                 Dim tempStr As String = String.Empty
 
-                ' Modes 1 and 2 store the single test's result directly, with no comparison.
                 If (ExamArgs.WindowMode = "1") Then
                     tempStr = "文章練習（單）"
-                    Score3 = Score1
-                    Err3 = Err1
                 ElseIf (ExamArgs.WindowMode = "2") Then
                     tempStr = "文章練習（雙）"
+                End If
+                ' Modes 1 and 2 store the current test's result directly, with no comparison.
+                If ExamArgs.TestNo = "1" Then
+                    Score3 = Score1
+                    Err3 = Err1
+                ElseIf ExamArgs.TestNo = "2" Then
                     Score3 = Score2
                     Err3 = Err2
                 End If
 
                 command.CommandText = "Insert into TempScore(ID,StuName,ClassName,ClassNum,Topic,Tno,Keyin,UseTime,TotTime,ErrPercen,Average,TestDate) Values (?,?,?,?,?,?,'NUM',?,?,?,?,?)"
                 ' Times are seconds, shown as minutes and seconds: 220 becomes "3分40秒".
-                SetParameters(command, ExamArgs.UserID, ExamArgs.UserName, ExamArgs.Department, ExamArgs.SeatNo, tempStr, ExamArgs.ExamPaperNo, Int(ExamArgs.UseExamTime / 60) & "分" & (ExamArgs.UseExamTime Mod 60) & "秒", Int(ExamArgs.TotalExamTime / 60) & "分" & (ExamArgs.TotalExamTime Mod 60) & "秒", Err3, Score3, Date.Now.ToString)
+                SetParameters(command, ExamArgs.UserID, ExamArgs.UserName, ExamArgs.Department, ExamArgs.SeatNo, tempStr, ExamArgs.ExamPaperNo & "-" & ExamArgs.TestNo, Int(ExamArgs.UseExamTime / 60) & "分" & (ExamArgs.UseExamTime Mod 60) & "秒", Int(ExamArgs.TotalExamTime / 60) & "分" & (ExamArgs.TotalExamTime Mod 60) & "秒", Err3, Score3, Date.Now.ToString)
                 command.ExecuteNonQuery()
             End If
 

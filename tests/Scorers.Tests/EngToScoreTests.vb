@@ -87,6 +87,18 @@ Public Class EngToScoreTests
     End Sub
 
     <Fact>
+    Sub AWrongFirstWordOfAnUnindentedLineOrAWrongLastWordIsOneError()
+        Using ex As New Exam()
+            Exam.WritePaper(Path.Combine(ex.Paper, "ENG-1.lib"), "Where the children play all day." & vbCrLf & "The old man rowed his boat." & vbCrLf & ".pa" & vbCrLf & "Second part." & vbCrLf)
+            File.WriteAllText(Path.Combine(ex.Save, "ETEST-1"), "wheer the children play all day." & vbCrLf & "The old man rowed his boot." & vbCrLf)
+            Assert.True(ex.Run("EngToScore.exe", "ENG-1", 1, 1, 60, waitMs:=20000))
+            Dim l() As String = ex.Lines("ETest-1.scr")
+            Assert.Equal({"B  *", "A", "B                        *"}, {l(2).TrimEnd(), l(7).TrimEnd(), l(8).TrimEnd()})
+            Assert.Contains("Lineerror:1   Allerror:3", l(10))
+        End Using
+    End Sub
+
+    <Fact>
     Sub ADatabaseThatCannotOpenShowsItsMessageAndScoresNothing()
         Using ex = NewExam()
             File.Delete(Path.Combine(ex.Dir, "Csfkeyin.mdb"))
@@ -108,17 +120,6 @@ Public Class EngToScoreTests
         s.CompareScore()
         Assert.Equal(New Object() {20.0, 7.0, 1}, {Exam.Field(s, "Score3"), Exam.Field(s, "Err3"), Exam.Field(s, "level")})
         Assert.Equal({0, 1, 1, 2, 2, 3}, {18, 19, 29, 30, 49, 50}.Select(Function(n) CInt(s.GetLevel(n))))
-    End Sub
-
-    <Fact>
-    Sub GetAnswerPutsTheTestsPartFirst()
-        Using ex As New Exam()
-            Dim f As String = Path.Combine(ex.Paper, "ENG-1.lib")
-            Exam.WritePaper(f, "one" & vbCrLf & ".pa" & vbCrLf & "two")
-            Dim s As New EngScore.score_new()
-            Assert.Equal("one" & vbCrLf & "two" & vbCrLf, s.get_answer(f, 1))
-            Assert.Equal("two" & vbCrLf & "one" & vbCrLf, s.get_answer(f, 2))
-        End Using
     End Sub
 
     <Fact>

@@ -15,13 +15,13 @@ Public Class NumToScoreTests
     <Fact>
     Sub Test1ScoresAndStoresATempScoreRow()
         Using ex = NewExam()
-            Assert.True(ex.Run("NumToScore.exe", "NUM-1", 1, 1, 90))
+            Assert.True(ex.Run("NumToScore.exe", "NUM-1", 2, 1, 90))
             Dim l() As String = ex.Lines("NTest-1.scr")
             Assert.Equal("成　　績：每分鐘擊鍵數（淨值）為       15擊", l(3))
             Assert.Equal({"32", "2", "22", "32", "6 %", "15"}, l.Skip(7).Take(6).Select(Function(x) x.Substring(x.IndexOf("：") + 1).Trim().Split(New String() {"   "}, StringSplitOptions.None)(0).Trim()))
             Assert.Equal({"     1       3                     809                  890      F", "     2       2                       0                   01      F"}, l.Skip(16))
             Dim r = ex.Rows("select * from TempScore")(0)
-            Assert.Equal({"A123456789", "文章練習（單）", "NUM-1", "NUM", "1分30秒", "10分0秒", "6", "15"},
+            Assert.Equal({"A123456789", "文章練習（雙）", "NUM-1-1", "NUM", "1分30秒", "10分0秒", "6", "15"},
                          Exam.Values(r, "ID", "Topic", "Tno", "Keyin", "UseTime", "TotTime", "ErrPercen", "Average"))
         End Using
     End Sub
@@ -29,10 +29,10 @@ Public Class NumToScoreTests
     <Fact>
     Sub Test2ScoresIntoTempScore()
         Using ex = NewExam()
-            Assert.True(ex.Run("NumToScore.exe", "NUM-1", 2, 2, 60))
+            Assert.True(ex.Run("NumToScore.exe", "NUM-1", 1, 2, 60))
             Assert.Equal("成　　績：每分鐘擊鍵數（淨值）為       23擊", ex.Lines("NTest-2.scr")(3))
             Dim r = ex.Rows("select * from TempScore")(0)
-            Assert.Equal({"文章練習（雙）", "0", "23"}, Exam.Values(r, "Topic", "ErrPercen", "Average"))
+            Assert.Equal({"文章練習（單）", "NUM-1-2", "0", "23"}, Exam.Values(r, "Topic", "Tno", "ErrPercen", "Average"))
         End Using
     End Sub
 
