@@ -4,9 +4,10 @@
 // JpnToScore reads JTEST-<TestNo> and stores JPN. It reads the comma-separated argument that EngToScore reads,
 // counts the characters of the answer in the save folder (white space left out), takes the time used from
 // the argument, writes <C|J>TEST-<TestNo>.SCR and .CHK beside the answer (Unicode), and stores the score as
-// EngToScore does for the window mode, in Csfkeyin.mdb beside it (through the OleDb stand-in).
+// EngToScore does for the window mode, in Csfkeyin.mdb beside it, or for window mode 5 in ANS.mdb in the save
+// folder (through the OleDb stand-in).
 // Left out: it does not judge which characters are right, so every character counts and the error count
-// and rate are 0 (the .CHK lists no wrong characters); and window mode 5 (ANS.mdb) is not written.
+// and rate are 0 (the .CHK lists no wrong characters).
 using System;
 using System.Data.OleDb;
 using System.Globalization;
@@ -44,7 +45,7 @@ static class ChnJpnToScore
 
         var builder = new OleDbConnectionStringBuilder();
         builder.Provider = "Microsoft.Jet.OLEDB.4.0";
-        builder.DataSource = AppDomain.CurrentDomain.BaseDirectory + "Csfkeyin.mdb";
+        builder.DataSource = mode == "5" ? savePath + "ANS.mdb" : AppDomain.CurrentDomain.BaseDirectory + "Csfkeyin.mdb";
         var cn = new OleDbConnection(builder.ConnectionString);
         var cmd = new OleDbCommand("", cn);
         cn.Open();
@@ -92,6 +93,23 @@ static class ChnJpnToScore
             Sql(cmd, found ? "UPDATE OfflineScore SET Score2=?, Err2=?, Score3=?, Err3=? WHERE SessionSeatNo=? AND Tno=?"
                     : "INSERT INTO OfflineScore(Score2, Err2, Score3, Err3, SessionSeatNo, Tno)VALUES(?,?,?,?,?,?)",
                 score, err, first ? score1 : score, first ? err1 : err, sessionSeatNo, paperNo).ExecuteNonQuery();
+        }
+        else if (mode == "5" && testNo == "1")
+        {
+            Sql(cmd, "Delete * from KeyIn where ExamPlaceNo=? and ExamNo=? and UserID=? AND ExamPaperNo=?", a[0], a[1], userID, paperNo).ExecuteNonQuery();
+            Sql(cmd, "INSERT INTO Keyin(ExamPlaceNo,ExamNo,UserID,ExamPaperNo,Score1,Err1,ExamDate)VALUES(?,?,?,?,?,?,?)",
+                a[0], a[1], userID, paperNo, score, err, now).ExecuteNonQuery();
+        }
+        else if (mode == "5" && testNo == "2")
+        {
+            OleDbDataReader r = Sql(cmd, "SELECT Score1,Err1 FROM Keyin WHERE ExamPlaceNo=? AND ExamNo=? and UserID=? AND ExamPaperNo=?", a[0], a[1], userID, paperNo).ExecuteReader();
+            bool found = r.Read();
+            double score1 = found ? Number(r["Score1"]) : 0, err1 = found ? Number(r["Err1"]) : 0;
+            r.Close();
+            bool first = score1 > score;
+            Sql(cmd, found ? "UPDATE Keyin SET Score2=?, Err2=?, Score=?, Err=?, ExamDate=? WHERE ExamPlaceNo=? AND ExamNo=? and UserID=? AND ExamPaperNo=?"
+                    : "INSERT INTO Keyin(Score2,Err2,Score,Err,ExamDate,ExamPlaceNo,ExamNo,UserID,ExamPaperNo)VALUES(?,?,?,?,?,?,?,?,?)",
+                score, err, first ? score1 : score, first ? err1 : err, now, a[0], a[1], userID, paperNo).ExecuteNonQuery();
         }
         cn.Close();
     }
