@@ -114,9 +114,10 @@ namespace KeyinWindow
                 //作答畫面類型
                 switch (Model.ExamArgs.WindowMode)
                 {
-                    //當作答畫面類型為1, 2時，固定存在 ApplicationPath 子目錄 CaiScr 下
+                    //當作答畫面類型為0, 1, 2時，固定存在 ApplicationPath 子目錄 CaiScr 下
                     //當作答畫面類型為3，固定存在 ApplicationPath 子目錄 ExamScr 下
 
+                    case "0":
                     case "1":
                     case "2":
                         Model.ExamArgs.SaveExamFilePath = AppDomain.CurrentDomain.BaseDirectory + @"CaiScr\";

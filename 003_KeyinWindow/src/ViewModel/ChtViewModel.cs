@@ -804,14 +804,14 @@ namespace KeyinWindow.ViewModel {
 
                             case "3":
                                 // The answer is written as UTF-16 to CTEST-<TestNo>, overwriting
-                                // any earlier file. Certification writes under ExamScr and
-                                // practice modes under CaiScr.
-                                sw = new StreamWriter(AppDomain.CurrentDomain.BaseDirectory + @"ExamScr\CTEST-" + ExamArgs.TestNo, false, Encoding.Unicode);
+                                // any earlier file. Certification writes under the backup folder,
+                                // where StartScore points the scorer, and practice modes under CaiScr.
+                                sw = new StreamWriter(ExamArgs.BackupSaveExamFilePath + "CTEST-" + ExamArgs.TestNo, false, Encoding.Unicode);
                                 sw.Write(ExamAreaText);
                                 sw.Close();
                                 StartScore();
-                                // Score files are copied only after StartScore returns.
-                                CommonFunction.CopyScrFiles(ExamArgs.SaveExamFilePath, ExamArgs.BackupSaveExamFilePath);
+                                // Score files are copied to ExamScr only after StartScore returns.
+                                CommonFunction.CopyScrFiles(ExamArgs.BackupSaveExamFilePath, ExamArgs.SaveExamFilePath);
                                 break;
                             case "2":
                             case "1":
@@ -851,11 +851,11 @@ namespace KeyinWindow.ViewModel {
                     Application.Current.Shutdown();
                 }
                 else if (ExamArgs.WindowMode == "3") {
-                    sw = new StreamWriter(AppDomain.CurrentDomain.BaseDirectory + @"ExamScr\CTEST-" + ExamArgs.TestNo, false, Encoding.Unicode);
+                    sw = new StreamWriter(ExamArgs.BackupSaveExamFilePath + "CTEST-" + ExamArgs.TestNo, false, Encoding.Unicode);
                     sw.Write(ExamAreaText);
                     sw.Close();
                     StartScore();
-                    CommonFunction.CopyScrFiles(ExamArgs.SaveExamFilePath, ExamArgs.BackupSaveExamFilePath);
+                    CommonFunction.CopyScrFiles(ExamArgs.BackupSaveExamFilePath, ExamArgs.SaveExamFilePath);
                 }
                 else {
                     win.Close();
