@@ -1,6 +1,7 @@
 // Stand-in for the teacher PC's score-collecting program, which is not in this repository: a console program
-// that listens on TCP port 700 and answers UploadScore's messages in the order ShowUploadProcess expects, each
-// reply written alone and Big5-encoded. It keeps what it receives in its folder: each score line appended to
+// that listens on TCP port 700 and answers UploadScore's messages in the order ShowUploadProcess expects, its
+// CloseSending and Waiting options (below) choosing the reply to the score line and to the file offer; each
+// reply is written alone and Big5-encoded. It keeps what it receives in its folder: each score line appended to
 // TestScore.txt, and the uploaded file under the name the client gave; every message is echoed to the console.
 // Usage: TeacherPC.exe [folder] [CloseSending | Waiting=seconds]
 //   CloseSending  answers the score line with CloseSending (the client marks TestScore_Student.IsSended and ends)

@@ -221,7 +221,7 @@ namespace KeyinWindow
                                 }
                                 break;
 
-                            // Soft version 5 opens KeyinMain whatever the window mode is.
+                            // Soft version 5 opens BasicDataInput whatever the window mode is.
                             case "5":
                                 {
                                     CommonForm.BasicDataInput Main = new CommonForm.BasicDataInput();

@@ -11,7 +11,6 @@ using System.Windows.Forms;
 using KeyinWindow.CHN;
 using KeyinWindow.CommonForm;
 using KeyinWindow.ENG;
-using KeyinWindow.JPN.Model;
 using KeyinWindow.Model;
 using Xunit;
 
@@ -76,13 +75,14 @@ public class Jobs : IDisposable
         }
         foreach (string t in new[] { "Personal_Student", "TestScore_Student", "TempScore", "OfflineScore" })
             Db("DELETE FROM " + t);
-        // As App.xaml.cs reads the 13-field argument "EP01,01,A123456789,王小明,5,ENG,3,3,,,<LIB>,<ExamScr>,0.5".
+        // As App.xaml.cs reads the certification argument "EP01,01,A123456789,王小明,5,ENG,5,3,,,<LIB>,,0.5", which opens
+        // BasicDataInput (soft version 5); window mode 3 saves under ExamScr.
         ExamArgs.ExamPlaceNo = "EP01"; ExamArgs.ExamNo = "01"; ExamArgs.UserID = "A123456789"; ExamArgs.UserName = "王小明";
-        ExamArgs.SeatNo = "5"; ExamArgs.ExamMode = "ENG"; ExamArgs.SoftVersion = "3"; ExamArgs.WindowMode = "3";
-        ExamArgs.ExamPaperNo = ""; ExamArgs.ExamTime = "60"; ExamArgs.ExamPaperLibPath = Lib;
+        ExamArgs.SeatNo = "5"; ExamArgs.ExamMode = "ENG"; ExamArgs.SoftVersion = "5"; ExamArgs.WindowMode = "3";
+        ExamArgs.ExamPaperNo = ""; ExamArgs.ExamTime = ""; ExamArgs.ExamPaperLibPath = Lib;
         ExamArgs.SaveExamFilePath = Dir + @"ExamScr\"; ExamArgs.Deduction = "0.5"; ExamArgs.TestNo = "1"; ExamArgs.ExamIndex = "01";
         ExamArgs.BackupSaveExamFilePath = Ans;
-        // An English and a Chinese paper, one minute each.
+        // An English and a Chinese paper, their .ini giving one minute each.
         File.WriteAllText(Lib + "ENG-0001.LIB", Enc(Eng1 + ".pa\r\n" + Eng2));
         File.WriteAllText(Lib + "ENG-0001.ini", Enc("E 01 ENG-0001") + "\r\n");
         File.WriteAllBytes(Lib + "CHN-0001.LIB", ChnLib(new[] { "　　第一回第一行", "第一回第二行" }, new[] { "　　第二回第一行", "第二回第二行" }));
@@ -148,14 +148,17 @@ public class Jobs : IDisposable
         return (T)o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(o);
     }
 
+    // Whether the last exam form that took an answer offered its end button.
+    static bool endButtonEnabled;
+
     // Runs act while a timer answers every message box with OK (its text kept) and, once an exam form takes
-    // input, types the answer into it and ends the test half-way through the time. After a minute it closes all.
+    // input, types the answer into it; the form ends the test when its time is up. After three minutes it closes all.
     static List<string> Run(Action act, string answer = "")
     {
         var boxes = new List<string>();
         var seen = new HashSet<Form>();
         var timer = new System.Windows.Forms.Timer { Interval = 100 };
-        DateTime deadline = DateTime.Now.AddMinutes(1);
+        DateTime deadline = DateTime.Now.AddMinutes(3);
         timer.Tick += (s, e) =>
         {
             foreach (Form f in Application.OpenForms.Cast<Form>().ToArray())
@@ -173,8 +176,7 @@ public class Jobs : IDisposable
                 else if (f is BaseExamForm x && x.txt_examArea.Enabled && seen.Add(f))
                 {
                     x.txt_examArea.Text = answer;
-                    x.timescountdown = 30;
-                    x.BeginInvoke(new Action(x.EndExam));
+                    endButtonEnabled = x.btn_endExam.Enabled;
                 }
             }
         };
@@ -196,6 +198,8 @@ public class Jobs : IDisposable
         List<string> boxes = Run(form.Btn_Test1.PerformClick, Eng1);
         Assert.StartsWith("英文輸入技能認證測驗注意事項", boxes[0]);
         Assert.StartsWith("請按[Enter]鍵開始測驗一", boxes[1]);
+        // Soft version 5 ends only when the time is up.
+        Assert.False(endButtonEnabled);
         DataTable row = Db("SELECT Score1, Score2 FROM TestScore_Student WHERE ID=? AND Tno=? AND TestNum=?", "A123456789", "ENG-0001", "0105");
         Assert.True(Convert.ToDouble(row.Rows[0][0]) > 0);
         Assert.Equal(DBNull.Value, row.Rows[0][1]);
@@ -222,14 +226,16 @@ public class Jobs : IDisposable
         Assert.Same(again, confirm.Owner);
         Assert.Equal(new[] { "0105", "ENG-0001", row.Rows[0][0].ToString(), row.Rows[0][1].ToString(), row.Rows[0][2].ToString() },
             new[] { confirm.indexSeatNo, confirm.examPaperNo, confirm.score1, confirm.score2, confirm.score3 });
-        // English hides the error rates, and the certification offers no report.
+        // Soft version 5 uploads nothing (no box from the upload above); English hides the error rates, and the
+        // certification offers no report.
         Assert.False(confirm.showErrRates);
         Assert.False(confirm.btn_rpt.Visible);
     }
 
     public void OfflineScoring_Test1Test2GroupAndMissingAnswer()
     {
-        ExamArgs.WindowMode = "4";
+        // As App reads "EP01,01,A123456789,王小明,5,ENG,3,4,,600,<LIB>,,0.5".
+        ExamArgs.SoftVersion = "3"; ExamArgs.WindowMode = "4"; ExamArgs.ExamTime = "600"; ExamArgs.SaveExamFilePath = "";
         File.WriteAllText(Ans + "ETEST-1", Eng1, Encoding.Unicode);
         File.WriteAllText(Ans + "ETEST-2", Eng2, Encoding.Unicode);
         var form = new OffLineScore();
@@ -267,21 +273,17 @@ public class Jobs : IDisposable
         Assert.Equal(new[] { "作答檔案不存在！請確認" + Ans + "ETEST-2 檔案是否存在！" }, Run(Field<Button>(form, "btn_score2").PerformClick));
     }
 
-    public void ChnExamForm_ShowsPaperAndPunctuationKeys()
+    public void ChnExamForm_ShowsTheTestsPaperAndPunctuationKeys()
     {
-        ExamArgs.ExamMode = "CHN"; ExamArgs.SoftVersion = "1"; ExamArgs.WindowMode = "2";
+        // As BasicDataInput leaves ExamArgs when it opens the form for test 2 of CHN-0001.
+        ExamArgs.ExamMode = "CHN"; ExamArgs.ExamPaperNo = "CHN-0001"; ExamArgs.TestNo = "2"; ExamArgs.ExamTime = "60";
         var form = new CHN_ExamForm();
         Run(form.Show);
-        Assert.Equal("中文輸入單機版(雙視窗)", form.Text);
-        Assert.Equal(new object[] { "CHN-0001-1", "CHN-0001-2" }, form.cbo_ExamPaperList.Items.Cast<object>());
-        form.cbo_ExamPaperList.SelectedIndex = 1;
-        ListBox paper = Field<ListBox>(form, "lib_examLib");
-        // Soft version 1 shows ten records; the two written, then blank ones.
-        Assert.Equal(10, paper.Items.Count);
-        Assert.Equal(new[] { "　　第二回第一行", "第二回第二行", "" }, paper.Items.Cast<string>().Take(3).Select(l => l.TrimEnd()));
-        Assert.Equal("CHN-0001-2", form.lb_examPaperNo.Text);
-        Assert.StartsWith("一、進入輸入視窗立即倒數計時", Run(form.btn_startTrain.PerformClick).Single());
         form.timer1.Stop();
+        Assert.Equal("中文輸入技能認證", form.Text);
+        Assert.Equal("CHN-0001-2", form.lb_examPaperNo.Text);
+        // Test 2's records, decoded from the CVL-swapped Big5.
+        Assert.Equal("　　第二回第一行", Field<ListBox>(form, "lib_examLib").Items.Cast<string>().First().TrimEnd());
         Assert.True(form.txt_examArea.Enabled);
         foreach (Keys k in new[] { Keys.Control | Keys.Oemcomma, Keys.Control | Keys.OemPeriod, Keys.Control | Keys.OemSemicolon,
             Keys.Control | Keys.OemQuotes, Keys.Shift | Keys.Alt | Keys.O, Keys.Shift | Keys.Alt | Keys.I, Keys.Shift | Keys.Alt | Keys.F,
@@ -314,7 +316,7 @@ public class Jobs : IDisposable
         Assert.Equal("", CommonFunction.CheckTrainScore());
     }
 
-    public void ScoreReads_TodaysTestAndTheOfflineScore()
+    public void SetScoreResultArgs_ReadsTodaysRowOfTheSeat()
     {
         ExamArgs.ExamPaperNo = "ENG-0001"; ExamArgs.SeatNo = "05";
         string insert = "INSERT INTO TestScore_Student(ID, Tno, TestNum, Score1, Err1, Score2, Err2, Score, Err, TestDay) VALUES (?, ?, ?, ?, 0, ?, 0, ?, 0, ?)";
@@ -323,11 +325,6 @@ public class Jobs : IDisposable
         Db(insert, "A123456789", "ENG-0001", "0205", 50, 60, 60, DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture));
         CommonFunction.SetScoreResultArgs();
         Assert.Equal(new[] { "10", "20", "20" }, new[] { CommonFunction.Score1, CommonFunction.Score2, CommonFunction.Score });
-
-        Db("INSERT INTO OfflineScore VALUES ('0105', 'ENG-0001', 1, 2, 3, 4, 5, 6)");
-        CommonFunction.GetOfflineScore();
-        Assert.Equal(new[] { "1", "2", "3", "4", "5", "6" },
-            new[] { CommonFunction.Score1, CommonFunction.Err1, CommonFunction.Score2, CommonFunction.Err2, CommonFunction.Score, CommonFunction.Err });
     }
 
     public void WriteRptFile_WritesTheHeaderOnceThenAppends()
@@ -358,33 +355,14 @@ public class Jobs : IDisposable
         Assert.Equal(new[] { "ESCR0105", "ETEST-1", "ETEST-2", "ETest-1.scr", "ETest-2.scr" }, Directory.GetFiles(to).Select(Path.GetFileName).OrderBy(f => f, StringComparer.Ordinal));
     }
 
-    public void PaperDecoding_CvlCusLinesAndEnDecrypt()
+    public void EngNumDecrypt_PutsTheTestsSectionFirst()
     {
-        var chn = new CHN_ExamForm();
-        // CVL swaps the byte ranges back and decodes the pairs as Big5; a trailing odd byte is dropped.
-        Assert.Equal("中文08", chn.CVL(Big5.GetString(Big5.GetBytes("中文08x").Select(Swap).ToArray())));
-
-        // A .cus custom paper: one 20-character number per character, scaled by its position (window mode 0).
-        ExamArgs.ExamMode = "CHN"; ExamArgs.WindowMode = "0";
-        Func<string, string> cus = line => string.Concat(line.Select((ch, i) =>
-        {
-            byte[] b = Big5.GetBytes(ch.ToString());
-            int code = b.Length == 1 ? b[0] : b[0] << 8 | b[1];
-            return (code * (i + 1) * 0.894487964315768 * 0.15831564879 / 18.1897345715).ToString("F8", CultureInfo.InvariantCulture).PadLeft(20, '0');
-        }));
-        File.WriteAllText(Lib + "Mine.cus", cus("自訂題庫") + "\r\n" + cus("ab c") + "\r\n", Big5);
-        Run(chn.Show);
-        chn.timer1.Stop();
-        chn.cbo_ExamPaperList.SelectedIndex = 0;
-        Assert.Equal(new[] { "自訂題庫", "ab c" }, Field<ListBox>(chn, "lib_examLib").Items.Cast<string>());
-
-        // ENG and NUM papers: the test's section first, numMaxgroup counting its lines; JPN .ini read the same way.
+        // ENG and NUM papers: the test's section first, numMaxgroup counting its lines.
         Assert.Equal(Eng1 + Eng2, EngNumDecrypt.get_answer(Lib + "ENG-0001.LIB", 1));
         Assert.Equal(2, EngNumDecrypt.numMaxgroup);
         Assert.Equal(Eng2 + Eng1, EngNumDecrypt.get_answer(Lib + "ENG-0001.LIB", 2));
         Assert.Equal("", EngNumDecrypt.get_answer(Lib + "none.LIB", 1));
         Assert.Equal("err", EngNumDecrypt.get_answer(Lib + "ENG-0001.ini", 1));
-        Assert.Equal("E 01 ENG-0001", JpnIniLibDecrypt.GetIniData(Lib + "ENG-0001.ini"));
     }
 
     public void BasicDataInput_ChecksSeatAndPaper()

@@ -8,8 +8,8 @@ using KeyinWindow.Model;
 namespace KeyinWindow.CommonForm
 {
     /// <summary>
-    /// 測驗視窗：the Windows Forms exam window for the mode in ExamArgs, the counterpart of
-    /// ChtViewModel. Practice (window modes 0 to 2) picks a time and a paper and starts on the
+    /// The Windows Forms exam window for the mode in ExamArgs, the counterpart of
+    /// ChtViewModel. Practice (window modes 1 and 2) picks a time and a paper and starts on the
     /// button; a certification test (window mode 3, or soft version 5) takes ExamPaperNo-TestNo and
     /// ExamTime and starts at once. The end saves the answer and runs the mode's scorer; a test then
     /// closes, a practice shows its result window.
@@ -166,7 +166,7 @@ namespace KeyinWindow.CommonForm
 
         private static bool IsPractice
         {
-            get { return (ExamArgs.WindowMode == "0" || ExamArgs.WindowMode == "1" || ExamArgs.WindowMode == "2") && ExamArgs.SoftVersion != "5"; }
+            get { return (ExamArgs.WindowMode == "1" || ExamArgs.WindowMode == "2") && ExamArgs.SoftVersion != "5"; }
         }
 
         private void BaseExamForm_Load(object sender, EventArgs e)
@@ -192,11 +192,7 @@ namespace KeyinWindow.CommonForm
                 return;
             }
             string windowStr = "(雙視窗)";
-            if (ExamArgs.WindowMode == "0")
-            {
-                windowStr = "(雙視窗自訂題庫練習)";
-            }
-            else if (ExamArgs.WindowMode == "1")
+            if (ExamArgs.WindowMode == "1")
             {
                 windowStr = "(單視窗)";
             }
@@ -205,15 +201,7 @@ namespace KeyinWindow.CommonForm
             // Ten minutes (index 2) is the default practice time.
             this.cbo_ExamTime.Items.AddRange(new object[] { 1, 5, 10, 15, 20, 25, 30, 40, 50, 60 });
             this.cbo_ExamTime.SelectedIndex = 2;
-            string[] filelist;
-            if (ExamArgs.WindowMode != "0")
-            {
-                filelist = Directory.GetFiles(ExamArgs.ExamPaperLibPath, ExamArgs.ExamMode.ToUpper() + "-0*.LIB");
-            }
-            else
-            {
-                filelist = Directory.GetFiles(ExamArgs.ExamPaperLibPath, "*.cus");
-            }
+            string[] filelist = Directory.GetFiles(ExamArgs.ExamPaperLibPath, ExamArgs.ExamMode.ToUpper() + "-0*.LIB");
             if (filelist.Length == 0)
             {
                 MessageBox.Show("系統發生錯誤，找不到試卷檔！", "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
@@ -224,16 +212,9 @@ namespace KeyinWindow.CommonForm
             foreach (string item in filelist)
             {
                 string ffilename = Path.GetFileName(item);
-                if (ExamArgs.WindowMode == "0")
-                {
-                    this.cbo_ExamPaperList.Items.Add(Path.GetFileNameWithoutExtension(ffilename));
-                }
-                else
-                {
-                    // Each LIB file gives both tests: ENG-0001.LIB lists ENG-0001-1 and ENG-0001-2.
-                    this.cbo_ExamPaperList.Items.Add(ffilename.Substring(0, 8) + "-1");
-                    this.cbo_ExamPaperList.Items.Add(ffilename.Substring(0, 8) + "-2");
-                }
+                // Each LIB file gives both tests: ENG-0001.LIB lists ENG-0001-1 and ENG-0001-2.
+                this.cbo_ExamPaperList.Items.Add(ffilename.Substring(0, 8) + "-1");
+                this.cbo_ExamPaperList.Items.Add(ffilename.Substring(0, 8) + "-2");
             }
         }
 
@@ -274,7 +255,7 @@ namespace KeyinWindow.CommonForm
         /// </summary>
         public virtual void cbo_ExamPaperList_SelectedIndexChanged(object sender, EventArgs e)
         {
-            if (ExamArgs.ExamMode.ToUpper() == "CHN" || ExamArgs.WindowMode == "0")
+            if (ExamArgs.ExamMode.ToUpper() == "CHN")
             {
                 return;
             }
@@ -415,7 +396,7 @@ namespace KeyinWindow.CommonForm
             this.lb_message.Visible = true;
             this.lb_message.Refresh();
             ExamArgs.ExamUseTime = (Convert.ToInt32(ExamArgs.ExamTime) - this.timescountdown).ToString();
-            string sSavePath = (ExamArgs.WindowMode == "0" || ExamArgs.WindowMode == "1" || ExamArgs.WindowMode == "2") ? ExamArgs.SaveExamFilePath : ExamArgs.BackupSaveExamFilePath;
+            string sSavePath = (ExamArgs.WindowMode == "1" || ExamArgs.WindowMode == "2") ? ExamArgs.SaveExamFilePath : ExamArgs.BackupSaveExamFilePath;
             StreamWriter sw = new StreamWriter(sSavePath + ExamArgs.ExamMode.Substring(0, 1).ToUpper() + "TEST-" + ExamArgs.TestNo, false, Encoding.Unicode);
             sw.Write(this.txt_examArea.Text);
             sw.Close();

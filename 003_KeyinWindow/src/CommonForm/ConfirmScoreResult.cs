@@ -7,7 +7,7 @@ using KeyinWindow.Model;
 namespace KeyinWindow.CommonForm
 {
     /// <summary>
-    /// 成績確認：index/seat, paper, the two test scores and the final score with their error rates,
+    /// Index/seat, paper, the two test scores and the final score with their error rates,
     /// filled in by CommonFunction.ShowConfirmScoreResult. The report button shows the group report
     /// that CommonFunction.WriteRptFile wrote (&lt;MODE&gt;SCR.RPT in the answer folder).
     /// </summary>

@@ -8,7 +8,7 @@ using KeyinWindow.Model;
 namespace KeyinWindow.ENG
 {
     /// <summary>
-    /// 英文評分結果：shows the report that EngToScore wrote, ETest-&lt;TestNo&gt;.scr in the folder it
+    /// Shows the report that EngToScore wrote, ETest-&lt;TestNo&gt;.scr in the folder it
     /// was given (CaiScr in practice, the answer folder in offline scoring). NUM_ScoreResult and
     /// JPN_ScoreResult show their scorers' reports the same way.
     /// </summary>

@@ -1,7 +1,7 @@
 namespace KeyinWindow.JPN
 {
     /// <summary>
-    /// 日文評分結果：JpnToScore's report, JTEST-&lt;TestNo&gt;.SCR (named as ChnToScore's CTEST-n.SCR),
+    /// JpnToScore's report, JTEST-&lt;TestNo&gt;.SCR (named as ChnToScore's CTEST-n.SCR),
     /// shown as ENG_ScoreResult shows EngToScore's.
     /// </summary>
     public class JPN_ScoreResult : ENG.ENG_ScoreResult

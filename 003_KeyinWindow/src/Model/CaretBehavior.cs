@@ -3,7 +3,7 @@ using System.Windows.Controls;
 namespace KeyinWindow.Model
 {
     /// <summary>
-    /// 游標位置：where the caret of the typing area is.
+    /// Where the caret of the typing area is.
     /// </summary>
     public static class CaretBehavior
     {

@@ -40,12 +40,11 @@ namespace KeyinWindow.Model
         }
 
         /// <summary>
-        /// 變更登入狀態：the name and seat just entered are now the logged-in practice user.
+        /// The name and seat just entered are now the logged-in practice user.
         /// </summary>
         public static void ChangeLoginStatus()
         {
             ExamArgs.IsLogin = true;
-            WriteLogFile("登入：姓名=" + ExamArgs.UserName + " 座號=" + ExamArgs.SeatNo);
         }
 
         /// <summary>

@@ -1,7 +1,7 @@
 namespace KeyinWindow.Model
 {
     /// <summary>
-    /// 試卷內容：one decoded display line of the paper.
+    /// One decoded display line of the paper.
     /// </summary>
     public class ExamPaperLineContent
     {

@@ -1,7 +1,7 @@
 namespace KeyinWindow.Model
 {
     /// <summary>
-    /// 練習試題選項：one paper number of the practice paper list, e.g. "CHN-0001-1".
+    /// One paper number of the practice paper list, e.g. "CHN-0001-1".
     /// </summary>
     public class ExamPaperNoListItem
     {

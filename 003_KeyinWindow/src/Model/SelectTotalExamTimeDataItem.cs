@@ -1,7 +1,7 @@
 namespace KeyinWindow.Model
 {
     /// <summary>
-    /// 練習時間選項：one entry of the practice time list, in minutes.
+    /// One entry of the practice time list, in minutes.
     /// </summary>
     public class SelectTotalExamTimeDataItem
     {

@@ -1,7 +1,7 @@
 namespace KeyinWindow.NUM
 {
     /// <summary>
-    /// 數字評分結果：NumToScore's report, NTest-&lt;TestNo&gt;.scr, shown as ENG_ScoreResult shows
+    /// NumToScore's report, NTest-&lt;TestNo&gt;.scr, shown as ENG_ScoreResult shows
     /// EngToScore's.
     /// </summary>
     public class NUM_ScoreResult : ENG.ENG_ScoreResult

@@ -160,7 +160,7 @@ namespace KeyinWindow.ViewModel
         }
 
         /// <summary>
-        /// 結束測驗; the view model that runs a test overrides it.
+        /// Ends the test; the view model that runs a test overrides it.
         /// </summary>
         protected virtual void EndExamEvent()
         {

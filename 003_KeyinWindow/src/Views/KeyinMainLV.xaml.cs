@@ -5,7 +5,7 @@ using KeyinWindow.ViewModel;
 namespace KeyinWindow.Views
 {
     /// <summary>
-    /// 技能認證開始畫面 (window mode 3): candidate, paper and drives, then test 1 and test 2;
+    /// The certification start screen (window mode 3): candidate, paper and drives, then test 1 and test 2;
     /// KeyinMainLVModel runs it.
     /// </summary>
     public partial class KeyinMainLV : Window

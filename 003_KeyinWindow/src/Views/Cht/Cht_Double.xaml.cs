@@ -1,7 +1,7 @@
 namespace KeyinWindow.Views.Cht
 {
     /// <summary>
-    /// 中文輸入雙視窗 (window modes 0 and 2): the paper's lines above the typing area. ChtViewModel runs it.
+    /// The Chinese double window (window modes 0 and 2): the paper's lines above the typing area. ChtViewModel runs it.
     /// </summary>
     public partial class Cht_Double : System.Windows.Window
     {

@@ -1,7 +1,7 @@
 namespace KeyinWindow.Views.Cht
 {
     /// <summary>
-    /// 中文輸入單視窗 (window mode 1): one typing area; the paper is read from paper. ChtViewModel runs it.
+    /// The Chinese single window (window mode 1): one typing area; the paper is read from paper. ChtViewModel runs it.
     /// </summary>
     public partial class Cht_Single : System.Windows.Window
     {
