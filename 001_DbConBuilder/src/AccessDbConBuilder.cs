@@ -8,6 +8,7 @@ namespace DbConBuilder
     /// </summary>
     public class AccessDbConBuilder
     {
+        [System.ThreadStatic]
         private static DbConnectionStringBuilder builder;
         public static DbConnectionStringBuilder GetBuilderWithPassword(string provider,string password, string filepath)
         {

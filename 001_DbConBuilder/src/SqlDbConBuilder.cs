@@ -4,6 +4,7 @@ namespace DbConBuilder
 {
     public class SqlDbConBuilder
     {
+       [System.ThreadStatic]
        private static DbConnectionStringBuilder builder;
         /// <summary>
         /// Adds a providerName entry alongside the connection keys, so the result carries both
@@ -11,8 +12,8 @@ namespace DbConBuilder
         /// </summary>
         public static DbConnectionStringBuilder GetBuilderWithIdPassword(string datasource,string initialCatalog,string ID,string password)
         {
-            // The static field is replaced on every call, so concurrent callers share one field;
-            // use the returned instance, not the field.
+            // The static field is per thread and replaced on every call; use the returned
+            // instance, not the field.
             builder = new DbConnectionStringBuilder();
             builder.Add("Data Source",datasource);
             builder.Add("Initial Catalog", initialCatalog);

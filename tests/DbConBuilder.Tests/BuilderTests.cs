@@ -45,3 +45,29 @@ public class BuilderTests
         Assert.False(integrated.ContainsKey("Password"));
     }
 }
+
+public class BuilderThreadTests
+{
+    [Fact]
+    public void EachCallerGetsItsOwnBuilderWhenThreadsBuildAtOnce()
+    {
+        bool mixed = false;
+        var threads = new System.Collections.Generic.List<System.Threading.Thread>();
+        for (int t = 0; t < 2; t++)
+        {
+            string name = "db" + t;
+            threads.Add(new System.Threading.Thread(() =>
+            {
+                for (int i = 0; i < 20000 && !mixed; i++)
+                {
+                    if ((string)AccessDbConBuilder.GetBuilderWithPassword(AccessDbProvider.JetOledb40, name, name + ".mdb")["Data Source"] != name + ".mdb"
+                        || (string)SqlDbConBuilder.GetBuilderWithIdPassword("srv", name, "sa", "pw")["Initial Catalog"] != name)
+                        mixed = true;
+                }
+            }));
+        }
+        threads.ForEach(th => th.Start());
+        threads.ForEach(th => th.Join());
+        Assert.False(mixed);
+    }
+}
