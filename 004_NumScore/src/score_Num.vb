@@ -152,6 +152,7 @@ Public Class score_Num
         Catch ex As Exception
             MessageBox.Show(ex.ToString())
         End Try
+        If db_connection.State = ConnectionState.Open Then db_connection.Close()
     End Sub
 
     ''' <summary>
@@ -305,8 +306,9 @@ Public Class score_Num
         Dim net_strikes As Integer = Math.Ceiling((Convert.ToDouble(net) / Convert.ToDouble(ex_time)) * 60) '(計算／考試時間)將分鐘數整數化，並且再向大帶一級
 
         ' minute is the padded whole-minute string, converted here to Double, so leftover seconds
-        ' are dropped. For example, 200 strikes over 150 seconds divides by 2 and gives 100.
-        Dim strikes_1minute As Integer = Math.Ceiling((strikes / minute)) '(計算／考試時間)將分鐘數整數化，並且再向大帶一級
+        ' are dropped. For example, 200 strikes over 150 seconds divides by 2 and gives 100. Under a
+        ' minute counts as one minute.
+        Dim strikes_1minute As Integer = Math.Ceiling((strikes / Math.Max(CDbl(minute), 1))) '(計算／考試時間)將分鐘數整數化，並且再向大帶一級
         Dim error_percent As String
         If strikes_1minute = 0 Then
             error_percent = "0"
@@ -377,12 +379,11 @@ Public Class score_Num
 
         writer_log.Close()
 
-        ' TestNo is compared as text here but as a number in ex_score. It must be exactly "1" or
-        ' "2" for the result to be recorded.
-        If ExamArgs.TestNo = "1" Then
+        ' p is the test just scored (1 or 2), also when TestNo 3 scores both in turn.
+        If p = 1 Then
             Err1 = error_percent
             Score1 = net_strikes
-        ElseIf ExamArgs.TestNo = "2" Then
+        ElseIf p = 2 Then
             Err2 = error_percent
             Score2 = net_strikes
         End If
@@ -403,7 +404,7 @@ Public Class score_Num
             Try
                 acs_database.Open()
 
-                If ExamArgs.TestNo = "1" Then
+                If p = 1 Then
 
                     ' The row is deleted before the insert, so rerunning test 1 leaves one row per
                     ' place, exam, user and paper.
@@ -417,7 +418,7 @@ Public Class score_Num
                     command.ExecuteNonQuery()
                 End If
 
-                If ExamArgs.TestNo = "2" Then
+                If p = 2 Then
 
                     Dim myDataReader As OleDbDataReader
                     command.CommandText = "SELECT * FROM Keyin WHERE ExamPlaceNo=? AND ExamNo=? and UserID=? AND ExamPaperNo=?"
@@ -480,7 +481,7 @@ Public Class score_Num
         Try
             ' Modes 3 and 4 use db_connection. If it failed to open, set_data had already returned
             ' and this point is never reached.
-            If ExamArgs.WindowMode = "3" And ExamArgs.TestNo = "1" Then
+            If ExamArgs.WindowMode = "3" And p = 1 Then
 
                 '模擬測驗
                 command.CommandText = "DELETE FROM TestScore_Student WHERE ID=? AND TestNum=? AND Tno=? AND Format(TestDay,'yyyy/MM/dd')=?"
@@ -493,7 +494,7 @@ Public Class score_Num
                 SetParameters(command, ExamArgs.UserName, ExamArgs.ExamIndex & ExamArgs.SeatNo, ExamArgs.ExamPaperNo, Score1, Err1, ExamArgs.TestRates, Date.Now.ToString("yyyy/MM/dd HH:mm:ss"), ExamArgs.UserID, System.Environment.MachineName)
                 command.ExecuteNonQuery()
 
-            ElseIf ExamArgs.WindowMode = "3" And ExamArgs.TestNo = "2" Then
+            ElseIf ExamArgs.WindowMode = "3" And p = 2 Then
                 command.CommandText = "select Score1,Err1 FROM TestScore_Student WHERE ID=? and Tno=? and TestNum=? AND Format(TestDay,'yyyy/MM/dd')=?"
                 SetParameters(command, ExamArgs.UserID, ExamArgs.ExamPaperNo, ExamArgs.ExamIndex & ExamArgs.SeatNo, Date.Now.ToString("yyyy/MM/dd"))
                 Dim myDataReader As OleDbDataReader
@@ -533,7 +534,7 @@ Public Class score_Num
                 ' The NSCR summary is written only in mode 3 after test 2.
                 SaveNSCRFile()
 
-            ElseIf ExamArgs.WindowMode = "4" And ExamArgs.TestNo = "1" Then
+            ElseIf ExamArgs.WindowMode = "4" And p = 1 Then
                 '離線測驗
                 command.CommandText = "SELECT * FROM OfflineScore WHERE SessionSeatNo=? AND Tno=?"
                 ' Offline rows are keyed only by session+seat and paper, with no user or date.
@@ -554,7 +555,7 @@ Public Class score_Num
                 SetParameters(command, ExamArgs.ExamIndex & ExamArgs.SeatNo, ExamArgs.ExamPaperNo, Score1, Err1)
                 command.ExecuteNonQuery()
 
-            ElseIf ExamArgs.WindowMode = "4" And ExamArgs.TestNo = "2" Then
+            ElseIf ExamArgs.WindowMode = "4" And p = 2 Then
                 command.CommandText = "SELECT * FROM OfflineScore WHERE SessionSeatNo=? AND Tno=?"
                 SetParameters(command, ExamArgs.ExamIndex & ExamArgs.SeatNo, ExamArgs.ExamPaperNo)
                 Dim ADP As New OleDbDataAdapter(command)
@@ -602,25 +603,23 @@ Public Class score_Num
                     tempStr = "文章練習（雙）"
                 End If
                 ' Modes 1 and 2 store the current test's result directly, with no comparison.
-                If ExamArgs.TestNo = "1" Then
+                If p = 1 Then
                     Score3 = Score1
                     Err3 = Err1
-                ElseIf ExamArgs.TestNo = "2" Then
+                ElseIf p = 2 Then
                     Score3 = Score2
                     Err3 = Err2
                 End If
 
                 command.CommandText = "Insert into TempScore(ID,StuName,ClassName,ClassNum,Topic,Tno,Keyin,UseTime,TotTime,ErrPercen,Average,TestDate) Values (?,?,?,?,?,?,'NUM',?,?,?,?,?)"
                 ' Times are seconds, shown as minutes and seconds: 220 becomes "3分40秒".
-                SetParameters(command, ExamArgs.UserID, ExamArgs.UserName, ExamArgs.Department, ExamArgs.SeatNo, tempStr, ExamArgs.ExamPaperNo & "-" & ExamArgs.TestNo, Int(ExamArgs.UseExamTime / 60) & "分" & (ExamArgs.UseExamTime Mod 60) & "秒", Int(ExamArgs.TotalExamTime / 60) & "分" & (ExamArgs.TotalExamTime Mod 60) & "秒", Err3, Score3, Date.Now.ToString)
+                SetParameters(command, ExamArgs.UserID, ExamArgs.UserName, ExamArgs.Department, ExamArgs.SeatNo, tempStr, ExamArgs.ExamPaperNo & "-" & p, Int(ExamArgs.UseExamTime / 60) & "分" & (ExamArgs.UseExamTime Mod 60) & "秒", Int(ExamArgs.TotalExamTime / 60) & "分" & (ExamArgs.TotalExamTime Mod 60) & "秒", Err3, Score3, Date.Now.ToString)
                 command.ExecuteNonQuery()
             End If
 
         Catch ex3 As Exception
             MessageBox.Show("練習模式資料庫錯誤！" & ex3.ToString())
         End Try
-
-        If db_connection.State = ConnectionState.Open Then db_connection.Close()
 
     End Sub
 
@@ -693,6 +692,7 @@ Public Class score_Num
         Dim tmp_str As String = ""
         Dim ans_File As StreamReader = New StreamReader(student_file)
         tmp_str = ans_File.ReadToEnd
+        ans_File.Close()
         Return tmp_str
     End Function
 
@@ -706,6 +706,7 @@ Public Class score_Num
         Dim tmp_str As String = ""
         Dim ans_File As StreamReader = New StreamReader(answer_file)
         Dim anc_data As String = ans_File.ReadToEnd
+        ans_File.Close()
         Dim decryptor As Crypt = New Crypt
         anc_data = decryptor.Decrypt(anc_data)
 
@@ -784,6 +785,7 @@ Public Class score_Num
             Try
                 sql_command.ExecuteNonQuery()
             Catch ex As Exception
+                MessageBox.Show("資料庫錯誤！" & ex.ToString())
             End Try
         End If
     End Sub

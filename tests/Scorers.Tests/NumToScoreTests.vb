@@ -71,6 +71,22 @@ Public Class NumToScoreTests
             Assert.True(ex.Run("NumToScore.exe", "NUM-1", 3, 3, 60))
             Assert.Equal("成　　績：每分鐘擊鍵數（淨值）為       22擊", ex.Lines("NTest-1.scr")(3))
             Assert.Equal("成　　績：每分鐘擊鍵數（淨值）為       23擊", ex.Lines("NTest-2.scr")(3))
+            ' Both results are stored, test 2 completing test 1's row.
+            Dim r = ex.Rows("select * from TestScore_Student")
+            Assert.Equal(1, r.Count)
+            Assert.Equal({"22", "23", "23"}, Exam.Values(r(0), "Score1", "Score2", "Score"))
+            Assert.True(ex.Run("NumToScore.exe", "NUM-1", 1, 3, 60))
+            Assert.Equal({"NUM-1-1 22", "NUM-1-2 23"}, ex.Rows("select * from TempScore order by Tno").Cast(Of DataRow).Select(Function(x) x("Tno") & " " & x("Average")))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub UnderAMinuteCountsAsOneMinuteForStrokesPerMinute()
+        Using ex = NewExam()
+            Assert.True(ex.Run("NumToScore.exe", "NUM-1", 1, 2, 30, "", 20000))
+            Dim l() As String = ex.Lines("NTest-2.scr")
+            Assert.Equal("成　　績：每分鐘擊鍵數（淨值）為       46擊", l(3))
+            Assert.Equal("23", l(10).Substring(l(10).IndexOf("：") + 1).Trim().Split(" "c)(0))
         End Using
     End Sub
 
