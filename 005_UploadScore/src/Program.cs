@@ -41,9 +41,9 @@ namespace UploadScore
                 OleDbConnection cn = new OleDbConnection(builder.ConnectionString);
                 OleDbCommand cm = new OleDbCommand("SELECT TOP 1 HostName FROM TeacherSet", cn);
                 cn.Open();
-                // The first HostName row becomes the server address; an empty table yields null
-                // here.
-                string HostIP = (string)cm.ExecuteScalar();
+                // The first HostName row becomes the server address; an empty table or an empty
+                // HostName yields null here.
+                string HostIP = cm.ExecuteScalar() as string;
                 ExamArgs.ServerIP = HostIP;
                 cn.Close();
                 //執行服務
