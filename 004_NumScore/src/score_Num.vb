@@ -785,7 +785,7 @@ Public Class score_Num
             Try
                 sql_command.ExecuteNonQuery()
             Catch ex As Exception
-                MessageBox.Show("資料庫錯誤！" & ex.ToString())
+                Throw
             End Try
         End If
     End Sub
