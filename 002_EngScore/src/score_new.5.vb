@@ -248,7 +248,7 @@ Partial Public Class score_new
                             If myview1.Item(k)("b_line").ToString = "" Then
                                 my_bline &= New String(" ", myview1.Item(k)("words").ToString.Length)
                             Else
-                                my_bline &= myview1.Item(k)("b_line").ToString & New String(" ", myview1.Item(k)("words").ToString.Length - 1)
+                                my_bline &= myview1.Item(k)("b_line").ToString & New String(" ", Math.Max(myview1.Item(k)("words").ToString.Length - 1, 0))
                             End If
                         Next
                         strWriter.WriteLine(my_bline)

@@ -117,8 +117,8 @@ Partial Public Class score_new
                 row = dtStudentWords.Select("ex_num=" & sr("ex_num") & " and line_number=" & sr("line_number"))
                 ar("line_errors") += 1
                 Dim w As String
-                ' The student line must have at least five characters here.
-                w = sr("line_words").ToString.Substring(0, 5)
+                ' At most the first five characters of the student line are taken.
+                w = sr("line_words").ToString.Substring(0, Math.Min(5, sr("line_words").ToString.Length))
                 If check_blank(w) = False Then
 
                     If w.StartsWith(" ") Then

@@ -82,9 +82,9 @@ Partial Public Class score_new
                                 c = get_student_word(s_words_list, answer_w, s_index)
                             End If
                         ElseIf answer_w = "  " Then
-                            ' Needs a previous answer word of at least two characters; its last
-                            ' two characters are passed along.
-                            c = get_student_word2(s_words_list, answer_w, Convert.ToInt32(a_words_list(a_index)("words_number").ToString), (a_words_list(a_index - 1)("words").ToString.Substring(a_words_list(a_index - 1)("words").ToString.Length - 2, 2)))
+                            ' The last two characters of the previous answer word are passed
+                            ' along: all of a one-character word, and "" at the line's start.
+                            c = get_student_word2(s_words_list, answer_w, Convert.ToInt32(a_words_list(a_index)("words_number").ToString), If(a_index > 0, Right(a_words_list(a_index - 1)("words").ToString, 2), ""))
                         ElseIf answer_w = "     " Then
                             c = get_student_word3(s_words_list, answer_w, s_index)
 
@@ -233,7 +233,7 @@ Partial Public Class score_new
                                 ' student word to it and clears its star.
                                 Dim a As IEnumerable(Of DataRow) = From a2 As DataRow _
                                                                   In dtAnswerWords.AsEnumerable _
-                                                                     Where (a2("ex_num") = p And a2("words") = a_words_list(a_index - 1)("words").ToString.Substring(a_words_list(a_index - 1)("words").ToString.Length - 2, 2) And a2("words_number") = (CInt(s_words_list(s_index)("words_number")) + 1) And a2("line_number").ToString() = ar("line_number").ToString()) _
+                                                                     Where (a2("ex_num") = p And a2("words") = If(a_index > 0, Right(a_words_list(a_index - 1)("words").ToString, 2), "") And a2("words_number") = (CInt(s_words_list(s_index)("words_number")) + 1) And a2("line_number").ToString() = ar("line_number").ToString()) _
                                                                      Select a2
                                 If a.Count = 0 Then
 

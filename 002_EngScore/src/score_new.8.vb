@@ -18,7 +18,7 @@ Partial Public Class score_new
                     For j = 0 To sr.Length - 1
                         If (sr(j).Item("word_compare").ToString = "0" Or sr(j).Item("word_compare").ToString = "101" Or sr(j).Item("word_compare").ToString = "102") And sr(j).Item("words") = tmp Then
                             ' A merge across a one- or two-space gap costs one line error less.
-                            ' The decrement happens once for each student token that matches.
+                            ' Only the first student token that matches is taken.
                             If ar(i - 1).Item("words") = "  " Or ar(i - 1).Item("words") = " " Then
                                 r.Item("line_word_errors") -= 1
                                 ar(i - 1).Item("a_line") = ""
@@ -36,6 +36,7 @@ Partial Public Class score_new
                                 ar(i - 2).Item("word_compare") = 1
                                 sr(j).Item("word_compare") = 1
                             End If
+                            Exit For
                         End If
                     Next
                 End If
@@ -71,8 +72,8 @@ Partial Public Class score_new
                     End If
                     ' This fires when the current word's compare value is at least 2 above the
                     ' next word's. For example, 5 against 3 means the student typed the later word
-                    ' first. k - 2 > 0 means k must be 3 or more.
-                    If acompare1 - acompare2 >= 2 And (k - 2 > 0) And ((k + 2) < ar_words.Length) And (k + 2) < sr_words.Length Then
+                    ' first. k - 2 >= 0 means k must be 2 or more.
+                    If acompare1 - acompare2 >= 2 And (k - 2 >= 0) And ((k + 2) < ar_words.Length) And (k + 2) < sr_words.Length Then
                         ' The mark is skipped when both neighbours two tokens away match the
                         ' student's tokens at the same index.
                         If sr_words(k - 2).Item("words") <> ar_words(k - 2).Item("words") Or sr_words(k + 2).Item("words") <> ar_words(k + 2).Item("words") Then
@@ -493,6 +494,7 @@ Partial Public Class score_new
         Dim str As String = ""
         Dim afile As StreamReader = New StreamReader(answer_file)
         Dim answer_data As String = afile.ReadToEnd()
+        afile.Close()
 
         Dim crypt As New Crypt()
         answer_data = crypt.Decrypt(answer_data)
@@ -519,6 +521,7 @@ Partial Public Class score_new
         Dim s As String = ""
         Dim sfile As StreamReader = New StreamReader(student_file)
         s = sfile.ReadToEnd()
+        sfile.Close()
         Return s
     End Function
 
@@ -609,7 +612,7 @@ Partial Public Class score_new
             Try
                 objCmd.ExecuteNonQuery()
             Catch ex As Exception
-
+                Throw
             End Try
 
         End If

@@ -143,4 +143,16 @@ Public Class EngToScoreTests
         Assert.Equal({"4 1 5", "4 2 ab", "4 3 2", "4 4 cd.", "5 1 0"},
                      dt.Rows.Cast(Of DataRow).Select(Function(r) r("line_number") & " " & r("words_number") & " " & If(r("words").ToString.Trim = "", CStr(r("words").ToString.Length), r("words"))))
     End Sub
+
+    <Fact>
+    Sub TwoSpacesTypedAsOneAfterAOneLetterWordOrAtALineStartAreOneMissingMark()
+        Using ex As New Exam()
+            Exam.WritePaper(Path.Combine(ex.Paper, "ENG-1.lib"), "We chose plan A  and it worked well for all." & vbCrLf & "  The old man rowed his boat." & vbCrLf & ".pa" & vbCrLf & "Second part." & vbCrLf)
+            File.WriteAllText(Path.Combine(ex.Save, "ETEST-1"), "We chose plan A and it worked well for all." & vbCrLf & "The old man rowed his boat." & vbCrLf)
+            Assert.True(ex.Run("EngToScore.exe", "ENG-1", 1, 1, 60, waitMs:=20000))
+            Dim l() As String = ex.Lines("ETest-1.scr")
+            Assert.Equal({l(0).IndexOf("  and"), 3}, {l(1).IndexOf("-"), l(7).IndexOf("-")})
+            Assert.Equal("Score:     14 Word/Min.    Allerror:3    Allstroke:72    UseTime:1Min0Sec", l.Last())
+        End Using
+    End Sub
 End Class
