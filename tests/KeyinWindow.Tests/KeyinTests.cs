@@ -327,6 +327,18 @@ public class Jobs : IDisposable
         Assert.Equal(new[] { "10", "20", "20" }, new[] { CommonFunction.Score1, CommonFunction.Score2, CommonFunction.Score });
     }
 
+    public void ScoreReads_KeepNoEarlierScoresForASeatWithoutRow()
+    {
+        ExamArgs.ExamPaperNo = "ENG-0001"; ExamArgs.SeatNo = "06";
+        foreach (Action read in new Action[] { CommonFunction.SetScoreResultArgs, CommonFunction.GetOfflineScore })
+        {
+            // The previous examinee's scores; seat 06 has no row today nor an OfflineScore row.
+            CommonFunction.Score1 = CommonFunction.Err1 = CommonFunction.Score2 = CommonFunction.Err2 = CommonFunction.Score = CommonFunction.Err = "10";
+            read();
+            Assert.Equal(new[] { "", "", "", "", "", "" }, new[] { CommonFunction.Score1, CommonFunction.Err1, CommonFunction.Score2, CommonFunction.Err2, CommonFunction.Score, CommonFunction.Err });
+        }
+    }
+
     public void WriteRptFile_WritesTheHeaderOnceThenAppends()
     {
         ExamArgs.WindowMode = "4"; ExamArgs.ExamPaperNo = "ENG-0001";

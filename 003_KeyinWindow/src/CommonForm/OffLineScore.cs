@@ -70,6 +70,7 @@ namespace KeyinWindow.CommonForm
                         MessageBox.Show("找不到試卷" + ExamArgs.ExamPaperNo + "檔案(lib)，離線評分無法評分！", "File not exist！");
                         CommonFunction.WriteLogFile("找不到試卷" + ExamArgs.ExamPaperNo + "檔案(lib)，離線評分無法評分！結束程式");
                         Application.Exit();
+                        return;
                     }
 
                     StreamReader StrWord = null;

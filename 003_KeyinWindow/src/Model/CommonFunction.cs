@@ -162,7 +162,8 @@ namespace KeyinWindow.Model
             }
             catch (Exception ex)
             {
-                pro.Kill();
+                // A scorer that never started has no process to kill; the original error is thrown.
+                try { pro.Kill(); } catch (InvalidOperationException) { }
                 throw ex;
             }
         }
@@ -297,8 +298,9 @@ namespace KeyinWindow.Model
                 DataTable dt = new DataTable();
                 OleDbDataAdapter da = new OleDbDataAdapter(cmd);
                 da.Fill(dt);
-                // When no row matches, the static score fields keep whatever values they held
-                // before.
+                // When no row matches, the static score fields are left empty, so no earlier
+                // examinee's scores are reported or uploaded.
+                CommonFunction.Score1 = CommonFunction.Err1 = CommonFunction.Score2 = CommonFunction.Err2 = CommonFunction.Score = CommonFunction.Err = "";
                 if (dt.Rows.Count > 0)
                 {
                     CommonFunction.Score1 = dt.Rows[0]["Score1"].ToString();
@@ -344,6 +346,8 @@ namespace KeyinWindow.Model
 
         private static void bgwSocket_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
+            if (e.Error != null)
+                MessageBox.Show("上傳測驗成績失敗！" + e.Error.Message, "error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
         }
 
         private static void UploadScore()
@@ -467,6 +471,7 @@ namespace KeyinWindow.Model
                 DataTable dt = new DataTable();
                 OleDbDataAdapter da = new OleDbDataAdapter(cmd);
                 da.Fill(dt);
+                CommonFunction.Score1 = CommonFunction.Err1 = CommonFunction.Score2 = CommonFunction.Err2 = CommonFunction.Score = CommonFunction.Err = "";
                 if (dt.Rows.Count > 0)
                 {
                     CommonFunction.Score1 = dt.Rows[0]["Score1"].ToString();

@@ -26,6 +26,7 @@ namespace KeyinWindow.Model
                     StringBuilder sAnswer = new StringBuilder();
                     StreamReader Read = new StreamReader(answer_file);
                     String strData = Read.ReadToEnd();
+                    Read.Close();
                     strData = EnDecrypt.Decrypt(strData);  // 解密
 
                     // The decrypted text must contain ".pa" followed by CRLF between sections.
@@ -46,7 +47,6 @@ namespace KeyinWindow.Model
                         numMaxgroup = splittest[1].Split('\n').Length - 1;
                         sAnswer.Append(splittest[1] + splittest[0]);
                     }
-                    Read.Close();
                     return sAnswer.ToString();
                 }
                 else

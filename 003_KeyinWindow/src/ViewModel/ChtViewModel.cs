@@ -325,10 +325,14 @@ namespace KeyinWindow.ViewModel {
                 ExamPaperNo = exampaperno;
                 libStr = ExamArgs.ExamPaperLibPath + exampaperno + ".cus";
                 StreamReader sr = new StreamReader(libStr, System.Text.Encoding.GetEncoding("big5"));
-                while (sr.Peek() >= 0) {
-                    paperContent.Add(new ExamPaperLineContent(CusFileDecrypt(sr.ReadLine())));
+                try {
+                    while (sr.Peek() >= 0) {
+                        paperContent.Add(new ExamPaperLineContent(CusFileDecrypt(sr.ReadLine())));
+                    }
                 }
-                sr.Close();
+                finally {
+                    sr.Close();
+                }
             }
 
             // A non-null list here is what StartExamEvent takes to mean that a paper was chosen.

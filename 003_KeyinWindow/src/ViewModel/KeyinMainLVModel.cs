@@ -861,7 +861,7 @@ namespace KeyinWindow.ViewModel
                 // scored again and only round two is offered, so round one is not restarted.
                 if (File.Exists(ExamArgs.BackupSaveExamFilePath + ExamArgs.ExamMode.Substring(0, 1) + "Test.reg"))
                 {
-                    StreamReader regReader = new StreamReader(BackupDiskSelectedItem + ExamArgs.ExamMode.Substring(0, 1) + "Test.reg");
+                    StreamReader regReader = new StreamReader(ExamArgs.BackupSaveExamFilePath + ExamArgs.ExamMode.Substring(0, 1) + "Test.reg");
                     string[] regStr = regReader.ReadToEnd().Split('\n');
                     regReader.Close();
                     if (IndexSeatNo == regStr[0].Trim() && regStr[1] == SelectExamPaperNo)
@@ -1171,12 +1171,13 @@ namespace KeyinWindow.ViewModel
         /// <param name="e"></param>
         private void OnLoadedEvent(RoutedEventArgs e)
         {
+            OleDbConnection con = null;
             try
             {
                 // The window is kept as Owner for the exam dialogs and so that SetExamPaperNoList
                 // can close it. It is set before that method's first call below.
                 win = e.OriginalSource as Window;
-                OleDbConnection con = new OleDbConnection(dbconbuilder.ConnectionString);
+                con = new OleDbConnection(dbconbuilder.ConnectionString);
 
                 OleDbCommand cmd = new OleDbCommand();
                 cmd.Connection = con;
@@ -1193,10 +1194,11 @@ namespace KeyinWindow.ViewModel
                 oda.Fill(dt);
                 // If no row matches, one is inserted and the select is run again, so dt holds the
                 // candidate's row for the display step below. If a row exists, it is only flagged
-                // as the current user.
+                // as the current user. OleDb binds by position, so the three select parameters
+                // fill the insert's three ?; those added below lie past the last one.
                 if (dt.Rows.Count == 0)
                 {
-                    cmd.CommandText = "Insert Into Personal_Student(Id,StuName,ClassNum,CurrentUser)values(?,?,?,?)";
+                    cmd.CommandText = "Insert Into Personal_Student(Id,StuName,ClassNum,CurrentUser)values(?,?,?,true)";
                     cmd.Parameters.Add("@ClassNum", OleDbType.VarChar, 3).Value = ExamArgs.SeatNo;
                     cmd.Parameters.Add("@CurrentUser", OleDbType.Boolean).Value = true;
 
@@ -1251,12 +1253,12 @@ namespace KeyinWindow.ViewModel
                 {
                     StreamReader regReader = new StreamReader(ExamArgs.BackupSaveExamFilePath + ExamArgs.ExamMode.Substring(0, 1) + "Test.reg");
                     string[] regStr = regReader.ReadToEnd().Split('\n');
+                    regReader.Close();
                     // The session part is kept from the saved Test.reg and the seat part comes
                     // from the database seat, zero-padded. For example, a Test.reg starting "0305"
                     // with SeatNo "7" gives "0307". The first line must hold at least two
                     // characters.
                     IndexSeatNo = regStr[0].Substring(0, 2) + string.Format("{0:D2}", Convert.ToInt32(SeatNo));
-                    regReader.Close();
                 }
                 else
                 {
@@ -1297,6 +1299,7 @@ namespace KeyinWindow.ViewModel
             }
             catch (Exception ex)
             {
+                if (con != null) con.Close();
                 MessageBox.Show(ex.ToString());
                 logger.Debug(ex.ToString());
             }
