@@ -107,7 +107,7 @@ Partial Public Class score_new
                     ' The loop visits every number up to max_no, and a number with no row makes
                     ' Select(...)(0) throw. The empty Catch skips that number and keeps going.
                     Try
-                        If dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & i)(0)("words") <> " " Then
+                        If dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & i)(0)("words") <> " " And dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & i)(0)("words") <> "  " Then
                             ' The error count is only lowered while it is at least 1, so clearing
                             ' marks never takes it below zero.
                             If ans_line(0)("line_word_errors") >= 1 Then
@@ -126,21 +126,21 @@ Partial Public Class score_new
                 max_words_ans = dtAnswerWords.Select("line_number =" & ans_line_number & " and ex_num=" & p & " and words_number=" & textc + 2)(0)("words")
                 If max_words_ans.StartsWith(string_stu) = True Then
                     dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & textc + 2)(0)("a_line") = ""
-                    dtStudentWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & min_words_no)(0)("b_line") = ""
-                    ans_line(0)("line_word_errors") = ans_line(0)("line_word_errors") - 1
+                    stm(0)("b_line") = ""
+                    If ans_line(0)("line_word_errors") >= 1 Then ans_line(0)("line_word_errors") = ans_line(0)("line_word_errors") - 1
                 End If
             Else
 
                 ' When the answer word just before the last match equals the student's last word
                 ' exactly, clearing starts one number earlier.
-                If textc > 1 Then
-                    If dtAnswerWords.Select("line_number =" & ans_line_number & " and ex_num=" & p & " and words_number=" & textc - 1)(0)("words") = string_stu Then
+                If textc > 2 Then
+                    If dtAnswerWords.Select("line_number =" & ans_line_number & " and ex_num=" & p & " and words_number=" & textc - 2)(0)("words") = string_stu Then
                         min_words_no = min_words_no - 1
                     End If
                 End If
                 For i As Integer = min_words_no To max_no
                     Try
-                        If dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & i)(0)("words") <> " " Then
+                        If dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & i)(0)("words") <> " " And dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & i)(0)("words") <> "  " Then
                             If ans_line(0)("line_word_errors") >= 1 Then
                                 ans_line(0)("line_word_errors") = ans_line(0)("line_word_errors") - 1
                             End If

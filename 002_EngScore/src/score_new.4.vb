@@ -60,15 +60,15 @@ Partial Public Class score_new
             Dim last_word As String = String.Empty
             Dim actual_answer_word As Integer
             If last_length = 0 Then
-                last_word = dtAnswerWords.Select("line_number=" & line_number & " and ex_num=" & p & " and words_number=" & max_len)(0).Item("words")
+                Dim dr_last() As DataRow = dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & max_len)
+                If dr_last.Length > 0 Then last_word = dr_last(0).Item("words")
                 actual_answer_word = max_len
             Else
-                ' This searches every answer word of every line and exercise, in table order, not
-                ' just the matched line.
-                Dim find_word_list = From kk In dtAnswerWords Where kk.Item("words").ToString.StartsWith(comp_word) Select kk
+                ' This searches the answer words of the matched line, in table order.
+                Dim find_word_list = From kk In dtAnswerWords Where kk.Item("line_number") = an_ex_num And kk.Item("ex_num") = p And kk.Item("words").ToString.StartsWith(comp_word) Select kk
                 If find_word_list.Count > 0 Then
-                    ' Every branch ends with Exit For, so only the first prefix match is ever
-                    ' examined.
+                    ' The first prefix match at or near max_len is taken; without one, the last
+                    ' prefix match of the line is.
                     For k As Integer = 0 To find_word_list.Count - 1
                         If find_word_list(k).Item("words").ToString.StartsWith(comp_word) Then
                             If find_word_list(k).Item("words_number") = max_len Then
@@ -76,18 +76,15 @@ Partial Public Class score_new
                                 actual_answer_word = find_word_list(k).Item("words_number")
                                 Exit For
                             Else
-                                ' The two tests amount to words_number - max_len < 3, so any
-                                ' earlier position or up to two places later is accepted. With
-                                ' max_len 5, a candidate at 7 is taken, while one at 8 falls to
-                                ' the last candidate in the list.
-                                If find_word_list(k).Item("words_number") - max_len < 3 Or find_word_list(k).Item("words_number") - max_len < -3 Then
+                                ' Up to two places before or after is accepted. With max_len 5,
+                                ' a candidate at 3 or 7 is taken, while one at 2 or 8 is not.
+                                If find_word_list(k).Item("words_number") - max_len < 3 And find_word_list(k).Item("words_number") - max_len > -3 Then
                                     last_word = find_word_list(k).Item("words")
                                     actual_answer_word = find_word_list(k).Item("words_number")
                                     Exit For
                                 Else
                                     last_word = find_word_list(find_word_list.Count - 1).Item("words")
                                     actual_answer_word = find_word_list(find_word_list.Count - 1).Item("words_number")
-                                    Exit For
                                 End If
 
                             End If
@@ -144,15 +141,15 @@ Partial Public Class score_new
                 End If
                 ' The error count is rebuilt from the a_line and b_line marks still set, which
                 ' replaces the decrements made in the loop above.
-                Dim ar_dras() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & an_ex_num & " and stu_line_number=" & line_number)
-                Dim std_dras() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number)
+                Dim ar_dras() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & an_ex_num & " and stu_line_number=" & line_number & " and ex_num=" & p)
+                Dim std_dras() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number & " and ex_num=" & p)
                 dr_answer(0).Item("line_word_errors") = std_dras.Length + ar_dras.Length
                 ' The line is treated as matched to its end, so its line-level error is reset.
                 dr_answer(0).Item("line_errors") = 0
             Else
                 ' This needs at least one student row flagged is_last_line, or index 0 throws.
                 Dim std_cklast_ln() As DataRow = dtStudent.Select("is_last_line=1")
-                Dim dr_ansstd() As DataRow = dtAnswerWords.Select("line_number=" & line_number)
+                Dim dr_ansstd() As DataRow = dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p)
                 ' When the answer's final word is shorter than the student's word, the student
                 ' word length is taken off line_strikes. If max_len lies inside the answer line,
                 ' the length of the answer word at that position is added back. An 8-letter
@@ -174,10 +171,10 @@ Partial Public Class score_new
                         If ansln.Length <> 0 Then
                             ansln(0).Item("a_line") = ""
                         End If
-                        Dim stdln() As DataRow = dtStudentWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & max_answer_word)
+                        Dim stdln() As DataRow = dtStudentWords.Select("line_number=" & line_number & " and ex_num=" & p & " and words_number=" & max_len)
                         If stdln.Length > 0 Then
                             stdln(0).Item("b_line") = ""
-                            dr_answer(0).Item("line_word_errors") = dr_answer(0).Item("line_word_errors") - 1
+                            If dr_answer(0).Item("line_word_errors") >= 1 Then dr_answer(0).Item("line_word_errors") = dr_answer(0).Item("line_word_errors") - 1
                         End If
                     End If
                 Else
@@ -202,8 +199,8 @@ Partial Public Class score_new
                         Catch ex As Exception
                         End Try
                     Next
-                    Dim ar_dras() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & an_ex_num & " and stu_line_number=" & line_number)
-                    Dim std_dras() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number)
+                    Dim ar_dras() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & an_ex_num & " and stu_line_number=" & line_number & " and ex_num=" & p)
+                    Dim std_dras() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number & " and ex_num=" & p)
                     dr_answer(0).Item("line_word_errors") = std_dras.Length + ar_dras.Length
                     dr_answer(0).Item("line_errors") = 0
                 End If

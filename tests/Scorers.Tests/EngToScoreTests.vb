@@ -155,4 +155,22 @@ Public Class EngToScoreTests
             Assert.Equal("Score:     14 Word/Min.    Allerror:3    Allstroke:72    UseTime:1Min0Sec", l.Last())
         End Using
     End Sub
+
+    <Fact>
+    Sub ThePartlyTypedLastLineIsScoredAgainstItsOwnAnswerLineAndAttempt()
+        Using ex As New Exam()
+            Exam.WritePaper(Path.Combine(ex.Paper, "ENG-1.lib"), "the farmer walks to the old oak tree near the barn by the gate" & vbCrLf &
+                "then he rests by the fire until the night" & vbCrLf & "and sleeps well under a quiet sky of stars" & vbCrLf & ".pa" & vbCrLf & "A second part." & vbCrLf)
+            ' Test 1 skips line 2 and ends on "unders" for "under"; test 2 skips "old" and stops at "th".
+            File.WriteAllText(Path.Combine(ex.Save, "ETEST-1"), "the farmer walks to the old oak tree near the barn by the gate" & vbCrLf & "and sleeps well unders" & vbCrLf)
+            File.WriteAllText(Path.Combine(ex.Save, "ETEST-2"), "A second part." & vbCrLf & "the farmer walks to the oak tree near th" & vbCrLf)
+            Assert.True(ex.Run("EngToScore.exe", "ENG-1", 3, 3, 60))
+            ' "unders" counts the strokes of "under" on paper line 3: 22 - 6 + 5.
+            Assert.StartsWith("Linestroke:21 ", ex.Lines("ETest-1.scr")(15))
+            ' Only "old" is missing; test 1's star on its line 2 is not counted in test 2.
+            Dim l() As String = ex.Lines("ETest-2.scr")
+            Assert.Equal({l(6).IndexOf(" old") + 1, l(6).IndexOf(" old") + 1}, {l(7).IndexOf("-"), l(7).LastIndexOf("-")})
+            Assert.Contains("Lineerror:1   Allerror:2", l(10))
+        End Using
+    End Sub
 End Class
