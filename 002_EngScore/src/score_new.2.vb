@@ -37,7 +37,7 @@ Partial Public Class score_new
                 ' line_words. For example, 4 of 7 is about 0.57 and passes, while 3 of 7 is
                 ' about 0.43 and fails. Both sides are converted to Double so the ratio is
                 ' compared as a fraction.
-                Dim my_select As DataRow() = dtCompare.Select("(CONVERT(word_corrects,'System.Double')/CONVERT(line_words,'System.Double'))>=0.5 and ans_line_number=" & ih)
+                Dim my_select As DataRow() = dtCompare.Select("(CONVERT(word_corrects,'System.Double')/CONVERT(line_words,'System.Double'))>=0.5 and ans_line_number=" & ih & " and ex_num=" & p)
                 If my_select.Length > 0 Then
                     Dim my_list_wd_correct As New List(Of Integer)
                     For i5 As Integer = 0 To my_select.Length - 1
@@ -210,7 +210,7 @@ Partial Public Class score_new
                                     ' added, so one answer line can be scored against several
                                     ' student lines.
                                     If ans_line(0)("line_compare").ToString = "0" Then
-                                        ans_line(0)("line_compare") = ih
+                                        ans_line(0)("line_compare") = dv_compare(ij)("stu_line_number").ToString
 
                                         Dim drr As DataRow() = dtAnswerWords.Select("line_number=" & ih & " and ex_num=" & p)
                                         For ik As Integer = 0 To drr.Length - 1
@@ -347,6 +347,7 @@ Partial Public Class score_new
                                     ' line_words instead of being copied from existing word
                                     ' rows.
                                     dr_student(0)("line_compare") = dr_answer(0)("line_number")
+                                    dr_student(0)("is_use") = 1
                                     Dim row_new_answer As DataRow = dtAnswer.NewRow
                                     row_new_answer("line_number") = dr_answer(0)("line_number").ToString
                                     row_new_answer("line_words") = dr_answer(0)("line_words").ToString
@@ -422,6 +423,7 @@ Partial Public Class score_new
                                         dtAnswerWords.Rows.Add(row_new_answerWords)
                                     End If
 
+                                    Exit For
                                 End If
                             Else
 
@@ -676,11 +678,11 @@ Partial Public Class score_new
 
                 End Try
 
-                Dim oooo As DataRow() = dtCompare.Select("stu_line_number=" & dr_student_line_compare_is_zero(l0)("line_number") & " and ans_line_number <=" & dr_stu + 5)
+                Dim oooo As DataRow() = dtCompare.Select("stu_line_number=" & dr_student_line_compare_is_zero(l0)("line_number") & " and ans_line_number <=" & dr_stu + 5 & " and ex_num=" & p)
                 Dim ij As Integer = oooo.Max(Function(x) x("word_corrects"))
 
                 ' Takes the first compare row with the best count for this student line.
-                Dim dr_compare_is_max As DataRow() = dtCompare.Select("stu_line_number=" & dr_student_line_compare_is_zero(l0)("line_number") & " and word_corrects=" & ij)
+                Dim dr_compare_is_max As DataRow() = dtCompare.Select("stu_line_number=" & dr_student_line_compare_is_zero(l0)("line_number") & " and word_corrects=" & ij & " and ex_num=" & p)
                 Dim ans_rows As DataRow() = dtAnswer.Select("line_number=" & dr_compare_is_max(0)("ans_line_number"))
                 If ans_rows.Length > 0 Then
                     ' Links only when that answer line is still free. Otherwise the student
@@ -719,7 +721,7 @@ Partial Public Class score_new
 
                 End Try
 
-                Dim aa As DataRow() = dtCompare.Select("stu_line_number=" & dr_student_line_compare_is_zero2(l2)("line_number") & " and ans_line_number >=" & dr_stu & " and ans_line_number <=" & dr_stu + 5)
+                Dim aa As DataRow() = dtCompare.Select("stu_line_number=" & dr_student_line_compare_is_zero2(l2)("line_number") & " and ans_line_number >=" & dr_stu & " and ans_line_number <=" & dr_stu + 5 & " and ex_num=" & p)
                 For l3 As Integer = 0 To aa.Count - 1
 
 

@@ -395,13 +395,13 @@ Partial Public Class score_new
             Err3 = Err2
             level = GetLevel(CInt(Score3))
         ElseIf Score1 = Score2 Then
-            ' On a tie, the error count comes from the attempt named by TestNo. For any other
-            ' TestNo, Err3 keeps its previous value.
+            ' On a tie, the error count comes from attempt 1 when TestNo names it, and from
+            ' attempt 2, whose score Score3 takes, for any other TestNo.
             Score3 = Score2
 
             If ExamArgs.TestNo = "1" Then
                 Err3 = Err1
-            ElseIf ExamArgs.TestNo = "2" Then
+            Else
                 Err3 = Err2
             End If
             level = GetLevel(CInt(Score3))
@@ -437,7 +437,7 @@ Partial Public Class score_new
                 If mDRX.Length > 0 Then
                     If mDRX(0).Item("line_compare") = i Then
                         mDRR(0).Item("is_reverse") = 1
-                        i = i + 2
+                        i = i + 1
                         If i = mMax Then
                             Exit For
                         End If

@@ -173,4 +173,41 @@ Public Class EngToScoreTests
             Assert.Contains("Lineerror:1   Allerror:2", l(10))
         End Using
     End Sub
+
+    <Fact>
+    Sub BothTestsLinkTest2sLinesByTest2sOwnComparisons()
+        Dim l() As String = (Part1 & Part2).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+        ' Test 2 types part 2's second line twice: one duplicate-line error, as when scored alone.
+        Using ex As New Exam()
+            Exam.WritePaper(Path.Combine(ex.Paper, "ENG-1.lib"), Part1 & ".pa" & vbCrLf & Part2)
+            File.WriteAllText(Path.Combine(ex.Save, "ETEST-1"), Part1 & Part2)
+            File.WriteAllText(Path.Combine(ex.Save, "ETEST-2"), String.Join(vbCrLf, l(3), l(4), l(4), l(0), "Every morning") & vbCrLf)
+            Assert.True(ex.Run("EngToScore.exe", "ENG-1", 3, 3, 120))
+            Dim r() As String = ex.Lines("ETest-2.scr")
+            Assert.Contains(r, Function(x) x.EndsWith("* Duplicate line"))
+            Assert.Equal("Score:     21 Word/Min.    Allerror:1    Allstroke:205    UseTime:2Min0Sec", r.Last())
+        End Using
+        ' Test 2 retypes the start of its first line and skips two lines: the retyped start goes
+        ' to the first free line after the first, not to where test 1's second line fitted.
+        Using ex As New Exam()
+            Exam.WritePaper(Path.Combine(ex.Paper, "ENG-1.lib"), Part1 & ".pa" & vbCrLf & Part2)
+            File.WriteAllText(Path.Combine(ex.Save, "ETEST-1"), String.Join(vbCrLf, l(0), l(3), l(4)) & vbCrLf)
+            File.WriteAllText(Path.Combine(ex.Save, "ETEST-2"), String.Join(vbCrLf, l(3), "     Typing tests measure both speed", l(4), l(2)) & vbCrLf)
+            Assert.True(ex.Run("EngToScore.exe", "ENG-1", 3, 3, 120))
+            Dim r() As String = ex.Lines("ETest-2.scr")
+            Assert.Equal("2       Typing tests measure both speed", r(Array.IndexOf(r, "3  " & l(0)) + 3))
+        End Using
+    End Sub
+
+    <Fact>
+    Sub ATieWhoseFirstLineFitsAnotherBetterLinksTheSecondLine()
+        Using ex As New Exam()
+            Exam.WritePaper(Path.Combine(ex.Paper, "ENG-1.lib"), "The old man rowed the boat and" & vbCrLf & "The old man rowed the boat and sang a song." & vbCrLf & "Then he walked home slowly at night." & vbCrLf & ".pa" & vbCrLf & "Second part." & vbCrLf)
+            File.WriteAllText(Path.Combine(ex.Save, "ETEST-1"), "The old man rowed the boat and sang a song." & vbCrLf & "The old man rowed the boat and" & vbCrLf & "Then he walked home slowly at night." & vbCrLf)
+            Assert.True(ex.Run("EngToScore.exe", "ENG-1", 1, 1, 60, waitMs:=20000))
+            Dim l() As String = ex.Lines("ETest-1.scr")
+            Assert.Equal({"2  The old man rowed the boat and", "1  The old man rowed the boat and sang a song."}, {l(3), l(9)})
+            Assert.Contains("Allerror:2", l.Last())
+        End Using
+    End Sub
 End Class
