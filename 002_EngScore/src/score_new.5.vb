@@ -286,11 +286,11 @@ Partial Public Class score_new
             score = 0
         End If
         '把2分離的分數儲存起來
-        If ExamArgs.TestNo = "1" Then
+        If p = 1 Then
             '無條件進位
             Score1 = Math.Ceiling(score).ToString
             Err1 = 0
-        ElseIf ExamArgs.TestNo = "2" Then
+        ElseIf p = 2 Then
             '無條件進位
             Score2 = Math.Ceiling(score).ToString
             Err2 = 0
@@ -332,14 +332,14 @@ Partial Public Class score_new
                 cmd.Parameters.AddWithValue("@UserID", ExamArgs.UserID & "")
                 cmd.Parameters.AddWithValue("@ExamPaperNo", ExamArgs.ExamPaperNo & "")
                 ' A first attempt replaces any earlier row for the same key, leaving one row.
-                If ExamArgs.TestNo = "1" Then
+                If p = 1 Then
                     cmd.CommandText = "Delete * from KeyIn where ExamPlaceNo=? and ExamNo=? and UserID=? AND ExamPaperNo=?"
                     cmd.ExecuteNonQuery()
                     cmd.CommandText = "INSERT INTO Keyin(ExamPlaceNo,ExamNo,UserID,ExamPaperNo,Score1,Err1,ExamDate)VALUES(?,?,?,?," & Score1 & "," & Err1 & ",'" & Date.Now.ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.DateTimeFormatInfo.InvariantInfo) & "')"
                     cmd.ExecuteNonQuery()
                 End If
 
-                If ExamArgs.TestNo = "2" Then
+                If p = 2 Then
                     cmd.CommandText = "SELECT * FROM Keyin WHERE ExamPlaceNo=? AND ExamNo=? and UserID=? AND ExamPaperNo=?"
                     Dim rdr As OleDb.OleDbDataReader
                     rdr = cmd.ExecuteReader
@@ -375,7 +375,7 @@ Partial Public Class score_new
 
             ' In mode 3 a first attempt adds a new row each time. GoTo L1 skips the second-attempt
             ' block.
-            If ExamArgs.WindowMode = "3" And ExamArgs.TestNo = "1" Then
+            If ExamArgs.WindowMode = "3" And p = 1 Then
 
                 ' Values without ? are built into the text. The five parameters below follow the
                 ' order of the ? marks: StuName, TestNum, Tno, SubtractScore, ID.
@@ -390,7 +390,7 @@ Partial Public Class score_new
                 GoTo L1
             End If
 
-            If ExamArgs.WindowMode = "3" And ExamArgs.TestNo = "2" Then
+            If ExamArgs.WindowMode = "3" And p = 2 Then
 
                 ' The date pattern 'yyyy/MM/dd H:m:s' must stay identical to the one in the UPDATE
                 ' below, because the row is found again by comparing this formatted text. Only
@@ -456,10 +456,10 @@ L1:
 
                 ' Practice runs store the current attempt's score as the final one, and each run
                 ' adds a new row.
-                If ExamArgs.TestNo = "1" Then
+                If p = 1 Then
                     Score3 = Score1
                     Err3 = Err1
-                ElseIf ExamArgs.TestNo = "2" Then
+                ElseIf p = 2 Then
                     Score3 = Score2
                     Err3 = Err2
                 End If
@@ -475,7 +475,7 @@ L1:
                 cmd.Parameters.AddWithValue("@ClassNum", ExamArgs.SeatNo & "")
                 cmd.Parameters.AddWithValue("@Topic", strMode)
                 ' Tno joins paper number and attempt: paper 12, attempt 2 gives "12-2".
-                cmd.Parameters.AddWithValue("@Tno", ExamArgs.ExamPaperNo & "-" & ExamArgs.TestNo)
+                cmd.Parameters.AddWithValue("@Tno", ExamArgs.ExamPaperNo & "-" & p)
 
                 cmd.ExecuteNonQuery()
             End If
@@ -486,7 +486,7 @@ L1:
         Try
             ' The first attempt deletes any earlier row for this seat and paper before inserting.
             ' The two parameters serve the SELECT, DELETE and INSERT in that order.
-            If ExamArgs.WindowMode = "4" And ExamArgs.TestNo = "1" Then
+            If ExamArgs.WindowMode = "4" And p = 1 Then
 
                 cmd.CommandText = "SELECT * FROM OfflineScore WHERE SessionSeatNo=? AND Tno=?"
                 cmd.Parameters.Clear()
@@ -508,7 +508,7 @@ L1:
 
                 cmd.CommandText = "INSERT INTO OfflineScore(SessionSeatNo,Tno,Score1,Err1)VALUES(?,?," & Score1 & "," & Err1 & ")"
                 cmd.ExecuteNonQuery()
-            ElseIf ExamArgs.WindowMode = "4" And ExamArgs.TestNo = "2" Then
+            ElseIf ExamArgs.WindowMode = "4" And p = 2 Then
                 Dim dtEng As New DataTable
                 Dim adp As OleDb.OleDbDataAdapter
                 cmd.CommandText = "SELECT * FROM OfflineScore WHERE SessionSeatNo=? AND Tno=?"
@@ -548,8 +548,6 @@ L1:
             MessageBox.Show("離線評分資料庫錯誤！" & ex.ToString)
         End Try
 
-        ' db_connection is closed here, so it must be reopened before any later use.
-        If db_connection.State = ConnectionState.Open Then db_connection.Close()
         strWriter.Close()
     End Sub
 

@@ -331,6 +331,7 @@ Partial Public Class score_new
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         End Try
+        If db_connection.State = ConnectionState.Open Then db_connection.Close()
 
     End Sub
     ''' <summary>

@@ -186,6 +186,8 @@ Public Class EngToScoreTests
             Dim r() As String = ex.Lines("ETest-2.scr")
             Assert.Contains(r, Function(x) x.EndsWith("* Duplicate line"))
             Assert.Equal("Score:     21 Word/Min.    Allerror:1    Allstroke:205    UseTime:2Min0Sec", r.Last())
+            ' Both scores are stored, test 2 completing test 1's row.
+            Assert.Equal({"33", "21", "33"}, Exam.Values(ex.Rows("select * from TestScore_Student")(0), "Score1", "Score2", "Score"))
         End Using
         ' Test 2 retypes the start of its first line and skips two lines: the retyped start goes
         ' to the first free line after the first, not to where test 1's second line fitted.
