@@ -171,7 +171,7 @@ Public Class score_Num
             Dim spath As String = ExamArgs.SaveExamFilePath & "NTEST-" & ExamArgs.TestNo
             If System.IO.File.Exists(spath) Then
                 write_to_table(answer_datas, ExamArgs.TestNo)
-                compoare_word()
+                compare_word()
                 write_log("NTest-" & ExamArgs.TestNo, ExamArgs.TestNo)
             End If
         Else
@@ -182,7 +182,7 @@ Public Class score_Num
                 If System.IO.File.Exists(spath) Then
                     Student_datas = get_Student(spath)
                     write_to_table(answer_datas, n)
-                    compoare_word()
+                    compare_word()
                     write_log("NTest-" & n, n)
                 End If
             Next
@@ -655,7 +655,7 @@ Public Class score_Num
     End Function
 
     '比對
-    Public Sub compoare_word()
+    Public Sub compare_word()
         For Each m_Row As Data.DataRow In dtCompare.Rows
             If System.DBNull.Value.Equals(m_Row("stu_word")) Then Exit For
             ' Strikes are the typed length plus one per entry, so "1234" counts 5.

@@ -128,7 +128,7 @@ Public Class NumToScoreTests
             NumScore.ExamArgs.SaveExamFilePath = ex.Save & Path.DirectorySeparatorChar
             File.WriteAllLines(Path.Combine(ex.Save, "NTest-1"), {"12", "3456", "7"})
             s.write_to_table("G01|12|345" & vbCrLf & "G12|78|9" & vbCrLf, 1)
-            s.compoare_word()
+            s.compare_word()
             ' Strokes are the typed length plus one; any difference is one error; unreached entries count nothing.
             Assert.Equal({"1 1 12 12 3 1 0", "1 2 345 3456 5 0 1", "12 1 78 7 2 0 1", "12 2 9  0 0 0"},
                          s.dtCompare.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" ", r.ItemArray)))
