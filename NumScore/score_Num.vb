@@ -705,13 +705,13 @@ Public Class score_Num
         Dim datas As String() = Nothing
         Dim tmp_str As String = ""
         Dim ans_File As StreamReader = New StreamReader(answer_file)
-        Dim anc_data As String = ans_File.ReadToEnd
+        Dim ans_data As String = ans_File.ReadToEnd
         ans_File.Close()
         Dim decryptor As Crypt = New Crypt
-        anc_data = decryptor.Decrypt(anc_data)
+        ans_data = decryptor.Decrypt(ans_data)
 
         '必須要把後面的空白字元也算到，否則每一行都會以\n開頭
-        datas = anc_data.Split(New String() {".pa" & vbCrLf}, StringSplitOptions.None)
+        datas = ans_data.Split(New String() {".pa" & vbCrLf}, StringSplitOptions.None)
 
         If iType = 1 Then
             tmp_str &= datas(0) & datas(1)
