@@ -690,9 +690,9 @@ Public Class score_Num
 
     Public Function get_Student(ByVal student_file As String) As String
         Dim tmp_str As String = ""
-        Dim ans_File As StreamReader = New StreamReader(student_file)
-        tmp_str = ans_File.ReadToEnd
-        ans_File.Close()
+        Dim stu_file As StreamReader = New StreamReader(student_file)
+        tmp_str = stu_file.ReadToEnd
+        stu_file.Close()
         Return tmp_str
     End Function
 
