@@ -347,7 +347,7 @@ Public Class score_Num
 
         Dim pos As Integer = 0 '小組數
         Dim bits As Integer = 0 '每小組輸入字數
-        Dim temp2 As Integer = 0
+        Dim rows_seen As Integer = 0
 
         ' Only wrong entries are listed, and the loop stops at the first entry with no typed text.
         For Each m_Row As Data.DataRow In dtCompare.Rows
@@ -363,7 +363,7 @@ Public Class score_Num
             End If
             ' The first row is skipped. After that, each group's tenth entry writes a separator if
             ' the group has any typed entry that is wrong.
-            If temp2 <> 0 Then '跳過第一次
+            If rows_seen <> 0 Then '跳過第一次
                 If m_Row("gp_word_number").ToString = "10" Then
                     Dim drs As Data.DataRow()
                     drs = dtCompare.Select("strikes <>0 and gp_number=" & m_Row("gp_number") & " and is_correct=0")
@@ -371,9 +371,9 @@ Public Class score_Num
                         writer_log.WriteLine("     ---------------------------------------------------------------")
                     End If
                 End If
-                temp2 += 1
+                rows_seen += 1
             Else '跳過第一次
-                temp2 += 1
+                rows_seen += 1
             End If
         Next '整行擊入檢查完成
 
