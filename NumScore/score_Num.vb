@@ -755,12 +755,10 @@ Public Class score_Num
         Dim line As Integer = 0
 
         Do
-            Dim temp_str As String = ""
 
             If Not stu_file.EndOfStream Then
                 tmp_row2 = dtCompare.Rows(line)
-                temp_str = stu_file.ReadLine()
-                tmp_row2("stu_word") = temp_str
+                tmp_row2("stu_word") = stu_file.ReadLine()
                 line += 1
             Else
                 stu_file.Close()
