@@ -755,7 +755,6 @@ Public Class score_Num
         Dim line As Integer = 0
 
         Do
-
             If Not stu_file.EndOfStream Then
                 tmp_row2 = dtCompare.Rows(line)
                 tmp_row2("stu_word") = stu_file.ReadLine()
