@@ -42,7 +42,7 @@ namespace UploadScore
             public Int32 remainder;
             public Int32 scount;
             public Int32 index = 0;
-            public Int32 progressPersent = 0;
+            public Int32 progressPercent = 0;
             public Boolean isSendScoreData;
             public StateObject(TcpClient client)
             {
@@ -181,7 +181,7 @@ namespace UploadScore
                     stream.Close();
                 }
                 client.Close();
-                DisplayResults(state.progressPersent, string.Format("發生錯誤：(error: {0})", ex.Message));
+                DisplayResults(state.progressPercent, string.Format("發生錯誤：(error: {0})", ex.Message));
                 NoConnection("無法連線至教師機！請確認教師電腦是否有開啟成績收錄系統！");
             }
         }
@@ -214,7 +214,7 @@ namespace UploadScore
                     stream.Close();
                 }
                 client.Close();
-                DisplayResults(state.progressPersent, string.Format("發生錯誤：(error: {0})", ex.Message));
+                DisplayResults(state.progressPercent, string.Format("發生錯誤：(error: {0})", ex.Message));
             }
         }
         /// <summary>
@@ -318,9 +318,9 @@ namespace UploadScore
                                             {
                                                 state.remainder = state.BufferSize;
                                             }
-                                            byte[] rmaindata = new byte[state.remainder];
-                                            System.Array.Copy(state.filebytes, state.index * state.BufferSize, rmaindata, 0, state.remainder);
-                                            AsynSendFileToServer(rmaindata, stream, state);
+                                            byte[] remaindata = new byte[state.remainder];
+                                            System.Array.Copy(state.filebytes, state.index * state.BufferSize, remaindata, 0, state.remainder);
+                                            AsynSendFileToServer(remaindata, stream, state);
                                         }
                                         else
                                         {
@@ -343,8 +343,8 @@ namespace UploadScore
                                     // Ceiling keeps the value within 1 to 100; with 3 chunks,
                                     // index 1 gives 34 and index 2 gives 67. The last chunk takes
                                     // the TheEnd branch, so 100 only comes from EndProcess.
-                                    state.progressPersent=Convert.ToInt32(Math.Ceiling(Convert.ToDouble(state.index) / state.scount * 100));
-                                    DisplayResults(state.progressPersent, "檔案上傳 " + state.progressPersent + "%");
+                                    state.progressPercent=Convert.ToInt32(Math.Ceiling(Convert.ToDouble(state.index) / state.scount * 100));
+                                    DisplayResults(state.progressPercent, "檔案上傳 " + state.progressPercent + "%");
                                 }
                                 else
                                 { 
@@ -382,7 +382,7 @@ namespace UploadScore
                     stream.Close();
                 }
                 client.Close();
-                DisplayResults(state.progressPersent, ex.Message);
+                DisplayResults(state.progressPercent, ex.Message);
             }
         }
         /// <summary>
@@ -422,18 +422,18 @@ namespace UploadScore
                 this.lab_message.Text = msg;
             }          
         }
-        private void DisplayResults(Int32 persent ,string text)
+        private void DisplayResults(Int32 percent ,string text)
         {
             if (this.InvokeRequired)
             {
-                this.BeginInvoke(new Action<Int32,string>(DisplayResults), persent, text);
+                this.BeginInvoke(new Action<Int32,string>(DisplayResults), percent, text);
             }
             else
             {
                 this.Text = text;
                 // ProgressBar throws if the value is outside 0 to 100. Reaching exactly 100 closes
                 // the form, so only the final success call passes 100.
-                progressBar1.Value = persent;
+                progressBar1.Value = percent;
                 if (progressBar1.Value == 100)
                 {
                     this.Close();
