@@ -19,22 +19,22 @@ namespace UploadScore
                 // The whole result arrives as one comma-separated argument; a missing argument or
                 // fewer than thirteen fields throws and ends in the message box.
                 string processargs = args[0];
-                string[] spiltargs = processargs.Split(',');
+                string[] splitargs = processargs.Split(',');
                 // Field order is fixed: ID, name, seat, paper, three score and error pairs, mode,
                 // time, computer.
-                ExamArgs.UserID = spiltargs[0];
-                ExamArgs.UserName = spiltargs[1];
-                ExamArgs.ExamIndexSeatNo = spiltargs[2];
-                ExamArgs.ExamPaperNo = spiltargs[3];
-                ExamArgs.Score1 = spiltargs[4];
-                ExamArgs.Err1 = spiltargs[5];
-                ExamArgs.Score2 = spiltargs[6];
-                ExamArgs.Err2 = spiltargs[7];
-                ExamArgs.Score3 = spiltargs[8];
-                ExamArgs.Err3 = spiltargs[9];
-                ExamArgs.keyinMode = spiltargs[10];
-                ExamArgs.ExamDateTime = spiltargs[11];
-                ExamArgs.ComputerName = spiltargs[12];
+                ExamArgs.UserID = splitargs[0];
+                ExamArgs.UserName = splitargs[1];
+                ExamArgs.ExamIndexSeatNo = splitargs[2];
+                ExamArgs.ExamPaperNo = splitargs[3];
+                ExamArgs.Score1 = splitargs[4];
+                ExamArgs.Err1 = splitargs[5];
+                ExamArgs.Score2 = splitargs[6];
+                ExamArgs.Err2 = splitargs[7];
+                ExamArgs.Score3 = splitargs[8];
+                ExamArgs.Err3 = splitargs[9];
+                ExamArgs.keyinMode = splitargs[10];
+                ExamArgs.ExamDateTime = splitargs[11];
+                ExamArgs.ComputerName = splitargs[12];
                 ExamArgs.TestRates = "0.5";
                 //取目前伺服器IP
                 DbConnectionStringBuilder builder = AccessDbConBuilder.GetBuilderWithPassword("Microsoft.ACE.OLEDB.12.0", "<db-password>", AppDomain.CurrentDomain.BaseDirectory + "Csfkeyin.mdb");
