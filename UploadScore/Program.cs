@@ -18,8 +18,7 @@ namespace UploadScore
             {
                 // The whole result arrives as one comma-separated argument; a missing argument or
                 // fewer than thirteen fields throws and ends in the message box.
-                string processargs = args[0];
-                string[] splitargs = processargs.Split(',');
+                string[] splitargs = args[0].Split(',');
                 // Field order is fixed: ID, name, seat, paper, three score and error pairs, mode,
                 // time, computer.
                 ExamArgs.UserID = splitargs[0];
@@ -43,8 +42,7 @@ namespace UploadScore
                 cn.Open();
                 // The first HostName row becomes the server address; an empty table or an empty
                 // HostName yields null here.
-                string HostIP = cm.ExecuteScalar() as string;
-                ExamArgs.ServerIP = HostIP;
+                ExamArgs.ServerIP = cm.ExecuteScalar() as string;
                 cn.Close();
                 //執行服務
                 Application.EnableVisualStyles();

@@ -121,7 +121,6 @@ namespace UploadScore
                 // If GetUserData finds no matching student, nothing follows the comma.
                 state.SendMsg = "[EnterMode] OA_Keyin," + GetUserData();
 
-                string address = String.Empty;
                 try
                 {
                     ipa = IPAddress.Parse(ExamArgs.ServerIP);
@@ -131,9 +130,7 @@ namespace UploadScore
                 }
                 catch (Exception)
                 {
-                    address = ExamArgs.ServerIP;
-
-                    tcpClient.BeginConnect(address, 700, new AsyncCallback(EndConnectCallback), state);
+                    tcpClient.BeginConnect(ExamArgs.ServerIP, 700, new AsyncCallback(EndConnectCallback), state);
                 }
             }
             catch (Exception)
