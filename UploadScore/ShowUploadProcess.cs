@@ -292,9 +292,7 @@ namespace UploadScore
                                 // start at offsets 0, 1023 and 2046, and the last one carries 454
                                 // bytes; an exact multiple of 1023 ends with a full chunk.
                                 double dcount = Math.Ceiling(state.filebytes.Length / Convert.ToDouble(state.BufferSize));
-                                // The literal 1023 matches BufferSize; both must stay equal or the
-                                // last-chunk length will not match the chunk offsets.
-                                state.remainder = state.filebytes.Length % 1023;
+                                state.remainder = state.filebytes.Length % state.BufferSize;
                                 state.scount = Convert.ToInt32(dcount);
                                 // The counts are recomputed from filebytes on every request, so
                                 // only index carries progress between round trips.
@@ -303,7 +301,7 @@ namespace UploadScore
                                     // An archive shorter than one chunk is written whole, and
                                     // scount is 1, so the next GetBinaryData moves straight to
                                     // TheEnd.
-                                    if (state.filebytes.Length < 1023)
+                                    if (state.filebytes.Length < state.BufferSize)
                                     {
                                         AsynSendFileToServer(state.filebytes, stream, state);
                                     }
