@@ -65,7 +65,7 @@ Partial Public Class score_new
 
     ''' <summary>
     ''' Adds the single-space tokens of each matched line but the last to its get_strikes, as
-    ''' chkeck_line_word_error does for the last line.
+    ''' check_line_word_error does for the last line.
     ''' </summary>
     Sub add_blank_strikes(ByVal p As Integer)
         For Each ar As DataRow In dtAnswer.Select("is_last_line=0 and line_compare>0 and ex_num=" & p)

@@ -246,7 +246,7 @@ Partial Public Class score_new
                 Dim dr_aw() As DataRow = dtAnswerWords.Select(strfil)
                 strfil = "line_number=" & dr(0).Item("line_number").ToString & " and ex_num=" & p
                 Dim dr_sw() As DataRow = dtStudentWords.Select(strfil)
-                chkeck_line_word_error(dr(0), dtv.Item(i).Row, dr_aw, p)
+                check_line_word_error(dr(0), dtv.Item(i).Row, dr_aw, p)
                 check_line_error(dr(0), dtv.Item(i).Row)
             End If
         Next
@@ -257,7 +257,7 @@ Partial Public Class score_new
             Dim drs() As DataRow = dtStudent.Select("line_number=" & dtv.Item(i)("line_compare").ToString & " and ex_num=" & p)
             If drs.Length > 0 Then
                 Dim dr_aw() As DataRow = dtAnswerWords.Select("stu_line_number=" & drs(0).Item("line_number") & " and line_number=" & dtv.Item(i)("line_number").ToString & " and ex_num=" & p)
-                chkeck_line_word_error(drs(0), dtv.Item(i).Row, dr_aw, p)
+                check_line_word_error(drs(0), dtv.Item(i).Row, dr_aw, p)
                 check_line_error(drs(0), dtv.Item(i).Row)
             End If
         Next

@@ -11,7 +11,7 @@ Partial Public Class score_new
     ''' <param name="ar">答案行DataRow</param>
     ''' <param name="a_words">答案單字</param>
     ''' <param name="p">Part選項</param>
-    Public Sub chkeck_line_word_error(ByVal sr As DataRow, ByVal ar As DataRow, ByVal a_words() As DataRow, ByVal p As Integer)
+    Public Sub check_line_word_error(ByVal sr As DataRow, ByVal ar As DataRow, ByVal a_words() As DataRow, ByVal p As Integer)
         Dim a_words_list(), s_words_list() As DataRow
         Dim s_index, a_index, c, j As Integer
         If a_words Is Nothing Then
