@@ -253,7 +253,7 @@ Partial Public Class score_new
     End Function
 
     '(考生單字, 標準單字, 開始搜尋index) return 考生單字的 index
-    Function get_student_wordByCpmpare(ByVal sr() As DataRow, ByVal str As String, ByVal start As Integer) As Integer
+    Function get_student_wordByCompare(ByVal sr() As DataRow, ByVal str As String, ByVal start As Integer) As Integer
         Dim i As Integer = -1
         Dim j As Integer = 0
         Dim k As Integer = 0

@@ -486,9 +486,9 @@ Partial Public Class score_new
                     mWord2 = mSRR(s_index).Item("words").ToString
                     '經由相同的字找到
                     If mWord <> mWord2 Then
-                        Dim new_index As Integer = get_student_wordByCpmpare(mSRR, mWord, s_index)
+                        Dim new_index As Integer = get_student_wordByCompare(mSRR, mWord, s_index)
                         If new_index <> -1 Then
-                            ' A match from get_student_wordByCpmpare is used only if it lies fewer
+                            ' A match from get_student_wordByCompare is used only if it lies fewer
                             ' than 10 student words from the current position. A farther match is
                             ' ignored and the current student word is compared instead.
                             If Math.Abs(new_index - s_index) < 10 Then
