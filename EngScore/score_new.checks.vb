@@ -76,7 +76,7 @@ Partial Public Class score_new
     ''' <summary>
     ''' Drops the entries that filterWord blanked, keeping the order of the rest.
     ''' </summary>
-    Private Function reAdjustcArray(ByVal aryWords As String()) As String()
+    Private Function reAdjustArray(ByVal aryWords As String()) As String()
         Return Array.FindAll(aryWords, Function(w) w <> "")
     End Function
 

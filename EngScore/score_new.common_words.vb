@@ -16,7 +16,7 @@ Partial Public Class score_new
 
             End If
         Next
-        aryWords = reAdjustcArray(aryWords)
+        aryWords = reAdjustArray(aryWords)
         filterWord = aryWords
     End Function
     Private Function IsUsuallyWord(ByVal strWords As String) As Boolean
