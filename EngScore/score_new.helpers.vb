@@ -1,5 +1,5 @@
 Imports System.IO
-Imports DbConBuilder.MsSqlDb
+Imports DbConBuilder
 
 
 Partial Public Class score_new
