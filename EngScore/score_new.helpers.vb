@@ -402,7 +402,7 @@ Partial Public Class score_new
                 Dim ar() As DataRow
                 ar = dtAnswer.Select("line_number=" & aline - 1 & " and ex_num=" & p)
                 If ar.Length > 0 Then
-                    ar(0).Item("is_paragrpah_last_line") = 1
+                    ar(0).Item("is_paragraph_last_line") = 1
                 End If
             End If
 
@@ -413,7 +413,7 @@ Partial Public Class score_new
 
         adr = dtAnswer.Select("line_number=" & aline - 1 & " and ex_num=" & p)
         If adr.Length > 0 Then
-            adr(0).Item("is_paragrpah_last_line") = 1
+            adr(0).Item("is_paragraph_last_line") = 1
         End If
         total_rows = dtAnswer.Rows.Count
 

@@ -35,7 +35,7 @@ Partial Public Class score_new
         Dim last_word_row As Integer
         Dim row() As DataRow
         ' The last line of a paragraph is exempt from the length rule.
-        If ar("is_paragrpah_last_line") = 0 Then
+        If ar("is_paragraph_last_line") = 0 Then
             Dim l_num As Integer
             l_num = sr("line_words").ToString.Length
             ' Allowed line length is 61 to 76 characters inclusive.

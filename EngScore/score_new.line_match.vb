@@ -222,7 +222,7 @@ Partial Public Class score_new
                                         row_new_answer("line_number") = ans_line(0)("line_number").ToString
                                         row_new_answer("line_words") = ans_line(0)("line_words").ToString
                                         row_new_answer("line_strikes") = 0
-                                        row_new_answer("is_paragrpah_last_line") = ans_line(0)("is_paragrpah_last_line").ToString
+                                        row_new_answer("is_paragraph_last_line") = ans_line(0)("is_paragraph_last_line").ToString
                                         row_new_answer("ex_num") = p
                                         row_new_answer("is_src") = 0
                                         row_new_answer("line_compare") = dv_compare(ij)("stu_line_number").ToString
@@ -610,7 +610,7 @@ Partial Public Class score_new
                                                             row_new_answer("line_words") = ans_line(0)("line_words").ToString
                                                             row_new_answer("line_strikes") = 0
 
-                                                            row_new_answer("is_paragrpah_last_line") = ans_line(0)("is_paragrpah_last_line").ToString
+                                                            row_new_answer("is_paragraph_last_line") = ans_line(0)("is_paragraph_last_line").ToString
 
                                                             row_new_answer("ex_num") = p
                                                             row_new_answer("is_src") = 0

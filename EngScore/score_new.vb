@@ -228,7 +228,7 @@ Partial Public Class score_new
         dcMe.DefaultValue = 0
         dtAnswer.Columns.Add(dcMe)
         dcMe = New DataColumn
-        dcMe.ColumnName = "is_paragrpah_last_line"
+        dcMe.ColumnName = "is_paragraph_last_line"
         dcMe.DataType = Type.GetType("System.Int32")
         dcMe.DefaultValue = 0
         dtAnswer.Columns.Add(dcMe)
