@@ -233,13 +233,13 @@ Partial Public Class score_new
                                             ' The copied word rows keep words_number from the
                                             ' source, so word positions line up with the
                                             ' original answer line.
-                                            Dim row_addNewAnswerWrods As DataRow = dtAnswerWords.NewRow
-                                            row_addNewAnswerWrods("words") = drr(ik)("words")
-                                            row_addNewAnswerWrods("words_number") = drr(ik)("words_number")
-                                            row_addNewAnswerWrods("line_number") = drr(ik)("line_number")
-                                            row_addNewAnswerWrods("stu_line_number") = dv_compare(ij)("stu_line_number").ToString
-                                            row_addNewAnswerWrods("ex_num") = p
-                                            dtAnswerWords.Rows.Add(row_addNewAnswerWrods)
+                                            Dim row_addNewAnswerWords As DataRow = dtAnswerWords.NewRow
+                                            row_addNewAnswerWords("words") = drr(ik)("words")
+                                            row_addNewAnswerWords("words_number") = drr(ik)("words_number")
+                                            row_addNewAnswerWords("line_number") = drr(ik)("line_number")
+                                            row_addNewAnswerWords("stu_line_number") = dv_compare(ij)("stu_line_number").ToString
+                                            row_addNewAnswerWords("ex_num") = p
+                                            dtAnswerWords.Rows.Add(row_addNewAnswerWords)
                                         Next
 
                                     End If
@@ -621,13 +621,13 @@ Partial Public Class score_new
 
                                                             Dim drr As DataRow() = dtAnswerWords.Select("line_number=" & my_ans_line_number & " and ex_num=" & p)
                                                             For ik As Integer = 0 To drr.Length - 1
-                                                                Dim row_addNewAnswerWrods As DataRow = dtAnswerWords.NewRow
-                                                                row_addNewAnswerWrods("words") = drr(ik)("words")
-                                                                row_addNewAnswerWrods("words_number") = drr(ik)("words_number")
-                                                                row_addNewAnswerWrods("line_number") = drr(ik)("line_number")
-                                                                row_addNewAnswerWrods("stu_line_number") = dv_compare_ans(ij)("stu_line_number").ToString
-                                                                row_addNewAnswerWrods("ex_num") = p
-                                                                dtAnswerWords.Rows.Add(row_addNewAnswerWrods)
+                                                                Dim row_addNewAnswerWords As DataRow = dtAnswerWords.NewRow
+                                                                row_addNewAnswerWords("words") = drr(ik)("words")
+                                                                row_addNewAnswerWords("words_number") = drr(ik)("words_number")
+                                                                row_addNewAnswerWords("line_number") = drr(ik)("line_number")
+                                                                row_addNewAnswerWords("stu_line_number") = dv_compare_ans(ij)("stu_line_number").ToString
+                                                                row_addNewAnswerWords("ex_num") = p
+                                                                dtAnswerWords.Rows.Add(row_addNewAnswerWords)
                                                             Next
 
                                                         End If
