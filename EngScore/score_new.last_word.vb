@@ -20,23 +20,23 @@ Partial Public Class score_new
 
         max_len = dtStudentWords.Compute("Max(words_number)", "line_number=" & line_number & " and ex_num=" & p & " and words <>' '")
         ' The student row's line_compare holds the matched answer line number, written in
-        ' compare_words_from_answer, so an_ex_num is an answer line and not an exercise number.
-        Dim an_ex_num As Integer = dtStudent.Select("ex_num=" & p & " and line_number=" & line_number)(0).Item("line_compare")
+        ' compare_words_from_answer.
+        Dim ans_line_number As Integer = dtStudent.Select("ex_num=" & p & " and line_number=" & line_number)(0).Item("line_compare")
         max_answer = 0
         ' Compute returns DBNull when no rows match, and its ToString is empty, so max_answer
         ' stays 0.
-        If dtAnswerWords.Compute("Max(words_number)", "line_number=" & an_ex_num & " and ex_num=" & p).ToString = "" Then
+        If dtAnswerWords.Compute("Max(words_number)", "line_number=" & ans_line_number & " and ex_num=" & p).ToString = "" Then
             max_answer = 0
         Else
-            max_answer = dtAnswerWords.Compute("Max(words_number)", "line_number=" & an_ex_num & " and ex_num=" & p).ToString
+            max_answer = dtAnswerWords.Compute("Max(words_number)", "line_number=" & ans_line_number & " and ex_num=" & p).ToString
         End If
-        dr_answer = dtAnswer.Select("line_number=" & an_ex_num & " and ex_num=" & p)
+        dr_answer = dtAnswer.Select("line_number=" & ans_line_number & " and ex_num=" & p)
 
         max_student = 0
         last_length = 0
         ' Variable last_length is used for finding the word matched in the answer already.
-        If Not dtAnswerWords.Compute("Max(words_number)", "words <> ' ' and word_compare>0 and line_number=" & an_ex_num & " and ex_num=" & p) Is System.DBNull.Value Then
-            last_length = dtAnswerWords.Compute("Max(words_number)", "words <> ' ' and word_compare>0 and line_number=" & an_ex_num & " and ex_num=" & p).ToString
+        If Not dtAnswerWords.Compute("Max(words_number)", "words <> ' ' and word_compare>0 and line_number=" & ans_line_number & " and ex_num=" & p) Is System.DBNull.Value Then
+            last_length = dtAnswerWords.Compute("Max(words_number)", "words <> ' ' and word_compare>0 and line_number=" & ans_line_number & " and ex_num=" & p).ToString
             strFilter = "word_compare=" & last_length & " and line_number=" & line_number & " and ex_num=" & p
             Dim dr1() As DataRow = dtAnswerWords.Select(strFilter)
             If dr1.Length = 0 Then
@@ -46,9 +46,9 @@ Partial Public Class score_new
                 If dr2.Length > 0 Then max_student = dr2(0).Item("words_number")
             End If
         End If
-        Dim total_un As Integer = dtAnswerWords.Compute("Count(words_number)", "words <> ' ' and word_compare=0 and line_number=" & an_ex_num & " and ex_num=" & p & " and words_number>" & last_length).ToString
+        Dim total_un As Integer = dtAnswerWords.Compute("Count(words_number)", "words <> ' ' and word_compare=0 and line_number=" & ans_line_number & " and ex_num=" & p & " and words_number>" & last_length).ToString
 
-        strFilter = "line_number =" & an_ex_num & " and ex_num=" & p & " and words_number>=" & last_length & " and words<>' '"
+        strFilter = "line_number =" & ans_line_number & " and ex_num=" & p & " and words_number>=" & last_length & " and words<>' '"
 
         Dim dras() As DataRow = dtAnswerWords.Select(strFilter)
 
@@ -60,12 +60,12 @@ Partial Public Class score_new
             Dim last_word As String = String.Empty
             Dim actual_answer_word As Integer
             If last_length = 0 Then
-                Dim dr_last() As DataRow = dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & max_len)
+                Dim dr_last() As DataRow = dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & max_len)
                 If dr_last.Length > 0 Then last_word = dr_last(0).Item("words")
                 actual_answer_word = max_len
             Else
                 ' This searches the answer words of the matched line, in table order.
-                Dim find_word_list = From kk In dtAnswerWords Where kk.Item("line_number") = an_ex_num And kk.Item("ex_num") = p And kk.Item("words").ToString.StartsWith(comp_word) Select kk
+                Dim find_word_list = From kk In dtAnswerWords Where kk.Item("line_number") = ans_line_number And kk.Item("ex_num") = p And kk.Item("words").ToString.StartsWith(comp_word) Select kk
                 If find_word_list.Count > 0 Then
                     ' The first prefix match at or near max_len is taken; without one, the last
                     ' prefix match of the line is.
@@ -93,20 +93,20 @@ Partial Public Class score_new
                 End If
             End If
             Dim dras1() As DataRow
-            dras1 = dtAnswerWords.Select("line_number =" & an_ex_num & " and ex_num=" & p & " and words_number=" & last_length)
+            dras1 = dtAnswerWords.Select("line_number =" & ans_line_number & " and ex_num=" & p & " and words_number=" & last_length)
             If dras1.Length > 0 Then
-                max_answer_word = Convert.ToInt32(dtAnswerWords.Select("line_number =" & an_ex_num & " and ex_num=" & p & " and words_number=" & last_length)(0).Item("words_number"))
+                max_answer_word = Convert.ToInt32(dtAnswerWords.Select("line_number =" & ans_line_number & " and ex_num=" & p & " and words_number=" & last_length)(0).Item("words_number"))
             End If
             ' Without a prefix candidate, the answer word at position last_length is used and
             ' clearing starts there.
             If last_word = String.Empty Then
-                If dtAnswerWords.Select("line_number =" & an_ex_num & " and ex_num=" & p & " and words_number=" & max_answer_word).Length > 0 Then
-                    last_word = dtAnswerWords.Select("line_number =" & an_ex_num & " and ex_num=" & p & " and words_number=" & max_answer_word)(0).Item("words")
+                If dtAnswerWords.Select("line_number =" & ans_line_number & " and ex_num=" & p & " and words_number=" & max_answer_word).Length > 0 Then
+                    last_word = dtAnswerWords.Select("line_number =" & ans_line_number & " and ex_num=" & p & " and words_number=" & max_answer_word)(0).Item("words")
                 End If
             Else
                 max_answer_word = actual_answer_word
             End If
-            Dim max_lincount As Integer = Convert.ToInt32(dtAnswerWords.Compute("Max(words_number)", "line_number =" & an_ex_num & " and ex_num=" & p))
+            Dim max_lincount As Integer = Convert.ToInt32(dtAnswerWords.Compute("Max(words_number)", "line_number =" & ans_line_number & " and ex_num=" & p))
             ' A prefix counts as a match, so "run" matches the answer word "running".
             If last_word.StartsWith(comp_word) Then
 
@@ -114,18 +114,18 @@ Partial Public Class score_new
                 ' words_number are tolerated. line_word_errors is never taken below 0.
                 For kj As Integer = max_answer_word To max_lincount
                     Try
-                        Dim line_word As String = dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & kj)(0).Item("words")
+                        Dim line_word As String = dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & kj)(0).Item("words")
                         If line_word <> " " And line_word <> "     " And line_word <> "  " Then
                             If dr_answer(0).Item("line_word_errors") >= 1 Then
                                 dr_answer(0).Item("line_word_errors") = dr_answer(0).Item("line_word_errors") - 1
                             End If
-                            dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & kj)(0).Item("a_line") = ""
+                            dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & kj)(0).Item("a_line") = ""
                         Else
                             ' Of the blank entries, only the two-space one has its mark cleared
                             ' here.
-                            If dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & kj)(0).Item("words") = "  " Then
+                            If dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & kj)(0).Item("words") = "  " Then
 
-                                dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & kj)(0).Item("a_line") = ""
+                                dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & kj)(0).Item("a_line") = ""
                             End If
                         End If
                     Catch ex As Exception
@@ -141,7 +141,7 @@ Partial Public Class score_new
                 End If
                 ' The error count is rebuilt from the a_line and b_line marks still set, which
                 ' replaces the decrements made in the loop above.
-                Dim ar_dras() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & an_ex_num & " and stu_line_number=" & line_number & " and ex_num=" & p)
+                Dim ar_dras() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & ans_line_number & " and stu_line_number=" & line_number & " and ex_num=" & p)
                 Dim std_dras() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number & " and ex_num=" & p)
                 dr_answer(0).Item("line_word_errors") = std_dras.Length + ar_dras.Length
                 ' The line is treated as matched to its end, so its line-level error is reset.
@@ -149,7 +149,7 @@ Partial Public Class score_new
             Else
                 ' This needs at least one student row flagged is_last_line, or index 0 throws.
                 Dim std_cklast_ln() As DataRow = dtStudent.Select("is_last_line=1")
-                Dim dr_ansstd() As DataRow = dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p)
+                Dim dr_ansstd() As DataRow = dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p)
                 ' When the answer's final word is shorter than the student's word, the student
                 ' word length is taken off line_strikes. If max_len lies inside the answer line,
                 ' the length of the answer word at that position is added back. An 8-letter
@@ -165,9 +165,9 @@ Partial Public Class score_new
                 ' matched word and the end of the line.
                 If last_length + 2 = max_lincount Then
 
-                    last_word = dtAnswerWords.Select("line_number =" & an_ex_num & " and ex_num=" & p & " and words_number=" & last_length + 2)(0).Item("words")
+                    last_word = dtAnswerWords.Select("line_number =" & ans_line_number & " and ex_num=" & p & " and words_number=" & last_length + 2)(0).Item("words")
                     If last_word.StartsWith(comp_word) Then
-                        Dim ansln() As DataRow = dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & last_length + 2)
+                        Dim ansln() As DataRow = dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & last_length + 2)
                         If ansln.Length <> 0 Then
                             ansln(0).Item("a_line") = ""
                         End If
@@ -181,25 +181,25 @@ Partial Public Class score_new
                     ' If the answer word just before the last match equals the student's word,
                     ' clearing starts one position earlier.
                     If last_length > 1 Then
-                        If dtAnswerWords.Select("line_number =" & an_ex_num & " and ex_num=" & p & " and words_number=" & last_length - 1)(0).Item("words") = comp_word Then
+                        If dtAnswerWords.Select("line_number =" & ans_line_number & " and ex_num=" & p & " and words_number=" & last_length - 1)(0).Item("words") = comp_word Then
                             max_answer_word = max_answer_word - 1
                         End If
                     End If
                     For kx As Integer = max_answer_word To max_lincount
                         Try
-                            If dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & kx)(0).Item("words") <> " " Then
-                                dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & kx)(0).Item("a_line") = ""
+                            If dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & kx)(0).Item("words") <> " " Then
+                                dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & kx)(0).Item("a_line") = ""
                             Else
-                                If dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & kx)(0).Item("words") = "  " Then
+                                If dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & kx)(0).Item("words") = "  " Then
 
-                                    dtAnswerWords.Select("line_number=" & an_ex_num & " and ex_num=" & p & " and words_number=" & kx)(0).Item("a_line") = ""
+                                    dtAnswerWords.Select("line_number=" & ans_line_number & " and ex_num=" & p & " and words_number=" & kx)(0).Item("a_line") = ""
 
                                 End If
                             End If
                         Catch ex As Exception
                         End Try
                     Next
-                    Dim ar_dras() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & an_ex_num & " and stu_line_number=" & line_number & " and ex_num=" & p)
+                    Dim ar_dras() As DataRow = dtAnswerWords.Select("a_line<>'' and line_number =" & ans_line_number & " and stu_line_number=" & line_number & " and ex_num=" & p)
                     Dim std_dras() As DataRow = dtStudentWords.Select("b_line<>'' and line_number=" & line_number & " and ex_num=" & p)
                     dr_answer(0).Item("line_word_errors") = std_dras.Length + ar_dras.Length
                     dr_answer(0).Item("line_errors") = 0
