@@ -12,9 +12,9 @@ Partial Public Class score_new
 
         Dim myview, myview1 As DataView
 
-        ' line_error_count sums strokes (printed as Allstroke) and line_total_error_count sums
+        ' line_total_stroke_count sums strokes (printed as Allstroke) and line_total_error_count sums
         ' errors (Allerror). Both start at 0.
-        Dim line_error_count, line_total_error_count, line_c_errors As Integer
+        Dim line_total_stroke_count, line_total_error_count, line_c_errors As Integer
         Dim score As Double
         line_total_error_count = 0
 
@@ -67,11 +67,11 @@ Partial Public Class score_new
                     ' the line end, less a five-space indent. Example: "     Hello" is 10
                     ' characters, giving 10 + 1 - 5 = 6.
                     If myview.Item(i)("line_words").ToString.StartsWith("     ") Then
-                        line_error_count = line_error_count + (myview.Item(i)("line_words").ToString.Length + 1 - 5)
-                        strWriter.WriteLine("Linestroke:" & myview.Item(i)("line_words").ToString.Length + 1 - 5 & "   Allstroke:" & line_error_count & "   Lineerror:" & line_c_errors & "   Allerror:" & line_total_error_count & "  - Loss Line")
+                        line_total_stroke_count = line_total_stroke_count + (myview.Item(i)("line_words").ToString.Length + 1 - 5)
+                        strWriter.WriteLine("Linestroke:" & myview.Item(i)("line_words").ToString.Length + 1 - 5 & "   Allstroke:" & line_total_stroke_count & "   Lineerror:" & line_c_errors & "   Allerror:" & line_total_error_count & "  - Loss Line")
                     Else
-                        line_error_count = line_error_count + (myview.Item(i)("line_words").ToString.Length + 1)
-                        strWriter.WriteLine("Linestroke:" & myview.Item(i)("line_words").ToString.Length + 1 & "   Allstroke:" & line_error_count & "   Lineerror:" & line_c_errors & "   Allerror:" & line_total_error_count & "  - Loss Line")
+                        line_total_stroke_count = line_total_stroke_count + (myview.Item(i)("line_words").ToString.Length + 1)
+                        strWriter.WriteLine("Linestroke:" & myview.Item(i)("line_words").ToString.Length + 1 & "   Allstroke:" & line_total_stroke_count & "   Lineerror:" & line_c_errors & "   Allerror:" & line_total_error_count & "  - Loss Line")
                     End If
                 End If
 
@@ -169,28 +169,28 @@ Partial Public Class score_new
                                     ' indent and are not counted as strokes: 40 strikes with the
                                     ' indent give 35.
                                     If drB(0)(0).ToString.StartsWith("     ") Then
-                                        line_error_count = line_error_count + (CInt(drB(0)("line_strikes").ToString) - 5)
-                                        abline = "Linestroke:" & CInt(drB(0)("line_strikes").ToString) - 5 & "    " & "Allstroke:" & line_error_count
+                                        line_total_stroke_count = line_total_stroke_count + (CInt(drB(0)("line_strikes").ToString) - 5)
+                                        abline = "Linestroke:" & CInt(drB(0)("line_strikes").ToString) - 5 & "    " & "Allstroke:" & line_total_stroke_count
                                     Else
-                                        line_error_count = line_error_count + CInt(drB(0)("line_strikes").ToString)
-                                        abline = "Linestroke:" & CInt(drB(0)("line_strikes").ToString) & "    " & "Allstroke:" & line_error_count
+                                        line_total_stroke_count = line_total_stroke_count + CInt(drB(0)("line_strikes").ToString)
+                                        abline = "Linestroke:" & CInt(drB(0)("line_strikes").ToString) & "    " & "Allstroke:" & line_total_stroke_count
                                     End If
                                 Else
-                                    abline = "Linestroke:0    " & "Allstroke:" & line_error_count
+                                    abline = "Linestroke:0    " & "Allstroke:" & line_total_stroke_count
                                 End If
 
                             Else
                                 If CInt(drB(0)("line_strikes").ToString) > CInt(myview.Item(i)("line_words").ToString.Trim.Length) + 1 Then
-                                    line_error_count = line_error_count + CInt(myview.Item(i)("line_words").ToString.Trim.Length) + 1
-                                    abline = "Linestroke:" & CInt(myview.Item(i)("line_words").ToString.Trim.Length + 1) & "    " & "Allstroke:" & line_error_count
+                                    line_total_stroke_count = line_total_stroke_count + CInt(myview.Item(i)("line_words").ToString.Trim.Length) + 1
+                                    abline = "Linestroke:" & CInt(myview.Item(i)("line_words").ToString.Trim.Length + 1) & "    " & "Allstroke:" & line_total_stroke_count
                                 Else
-                                    line_error_count = line_error_count + CInt(drB(0)("line_strikes").ToString)
-                                    abline = "Linestroke:" & CInt(drB(0)("line_strikes").ToString) & "    " & "Allstroke:" & line_error_count
+                                    line_total_stroke_count = line_total_stroke_count + CInt(drB(0)("line_strikes").ToString)
+                                    abline = "Linestroke:" & CInt(drB(0)("line_strikes").ToString) & "    " & "Allstroke:" & line_total_stroke_count
                                 End If
                             End If
                         Else
-                            line_error_count = line_error_count + CInt(myview.Item(i)("line_words").ToString.Trim.Length) + 1
-                            abline = "Linestroke:" & CInt(myview.Item(i)("line_words").ToString.Trim.Length + 1) & "    " & "Allstroke:" & line_error_count
+                            line_total_stroke_count = line_total_stroke_count + CInt(myview.Item(i)("line_words").ToString.Trim.Length) + 1
+                            abline = "Linestroke:" & CInt(myview.Item(i)("line_words").ToString.Trim.Length + 1) & "    " & "Allstroke:" & line_total_stroke_count
                         End If
 
                         myview1.Sort = "line_number asc"
@@ -261,7 +261,7 @@ Partial Public Class score_new
                 End If
 
                 line_total_error_count = line_total_error_count + CInt(drB(j)("line_word_errors").ToString) + CInt(drB(j)("line_errors").ToString)
-                abline = "Linestroke:0     Allstroke:" & line_error_count
+                abline = "Linestroke:0     Allstroke:" & line_total_stroke_count
                 abline += "   Lineerror:" & CInt(drB(j)("line_word_errors").ToString) + CInt(drB(j)("line_errors").ToString) & "   Allerror:" & line_total_error_count & "   " & drB(j)("line_extra_data")
                 strWriter.WriteLine(abline)
                 strWriter.WriteLine()
@@ -275,11 +275,11 @@ Partial Public Class score_new
         Next
 
         '評分時顯示的分數
-        score = (line_error_count - line_total_error_count * ExamArgs.TestRates) / para2 / ex_time * 60
-        Dim errornum As Integer = line_error_count - (line_total_error_count * ExamArgs.TestRates)
+        score = (line_total_stroke_count - line_total_error_count * ExamArgs.TestRates) / para2 / ex_time * 60
+        Dim errornum As Integer = line_total_stroke_count - (line_total_error_count * ExamArgs.TestRates)
         Dim iScreen As Double
 
-        iScreen = line_total_error_count / line_error_count * 100
+        iScreen = line_total_error_count / line_total_stroke_count * 100
 
         '當分數負數時，則寫0
         If score < 0 Then
@@ -300,7 +300,7 @@ Partial Public Class score_new
         ' ex_time in seconds is split into minutes and seconds: 125 gives 2Min5Sec.
         intH = ex_time \ 60
         intM = ex_time Mod 60
-        strWriter.WriteLine("Score:     " & Math.Ceiling(score).ToString & " Word/Min." & "    Allerror:" & line_total_error_count & "    Allstroke:" & line_error_count & "    UseTime:" & intH & "Min" & intM & "Sec")
+        strWriter.WriteLine("Score:     " & Math.Ceiling(score).ToString & " Word/Min." & "    Allerror:" & line_total_error_count & "    Allstroke:" & line_total_stroke_count & "    UseTime:" & intH & "Min" & intM & "Sec")
         ' The report is closed before any database work, so it is complete even if a save fails.
         ' The second Close at the end has no further effect.
         strWriter.Close()
@@ -467,7 +467,7 @@ L1:
                 ' UseExamTime is in seconds and is written as minutes and seconds: 125 gives 2分5秒.
                 ' TestDate uses the current culture's date format, not the fixed pattern used for
                 ' the other tables.
-                cmd.CommandText = "Insert into TempScore(ID,StuName,ClassName,ClassNum,Topic,Tno,Keyin,UseTime,TotalChr,RightChr,ErrChr,ErrPercen,Average,TestDate,LocalHostName) Values (?,?,?,?,?,?,'" & "ENG" & "','" & CInt(Math.Floor(ExamArgs.UseExamTime / 60)) & "分" & ExamArgs.UseExamTime Mod 60 & "秒'," & line_error_count & "," & errornum & "," & line_total_error_count & "," & Err3 & "," & Score3 & ",'" & Date.Now.ToString & "','" & My.Computer.Name & "')"
+                cmd.CommandText = "Insert into TempScore(ID,StuName,ClassName,ClassNum,Topic,Tno,Keyin,UseTime,TotalChr,RightChr,ErrChr,ErrPercen,Average,TestDate,LocalHostName) Values (?,?,?,?,?,?,'" & "ENG" & "','" & CInt(Math.Floor(ExamArgs.UseExamTime / 60)) & "分" & ExamArgs.UseExamTime Mod 60 & "秒'," & line_total_stroke_count & "," & errornum & "," & line_total_error_count & "," & Err3 & "," & Score3 & ",'" & Date.Now.ToString & "','" & My.Computer.Name & "')"
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@ID", ExamArgs.UserID & "")
                 cmd.Parameters.AddWithValue("@StuName", ExamArgs.UserName & "")
