@@ -296,11 +296,11 @@ Partial Public Class score_new
             Err2 = 0
         End If
         strWriter.WriteLine("FileName:" & student_file_name & ".scr")
-        Dim intH, intM As Integer
+        Dim intMin, intSec As Integer
         ' ex_time in seconds is split into minutes and seconds: 125 gives 2Min5Sec.
-        intH = ex_time \ 60
-        intM = ex_time Mod 60
-        strWriter.WriteLine("Score:     " & Math.Ceiling(score).ToString & " Word/Min." & "    Allerror:" & line_total_error_count & "    Allstroke:" & line_total_stroke_count & "    UseTime:" & intH & "Min" & intM & "Sec")
+        intMin = ex_time \ 60
+        intSec = ex_time Mod 60
+        strWriter.WriteLine("Score:     " & Math.Ceiling(score).ToString & " Word/Min." & "    Allerror:" & line_total_error_count & "    Allstroke:" & line_total_stroke_count & "    UseTime:" & intMin & "Min" & intSec & "Sec")
         ' The report is closed before any database work, so it is complete even if a save fails.
         ' The second Close at the end has no further effect.
         strWriter.Close()
