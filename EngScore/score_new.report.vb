@@ -276,7 +276,7 @@ Partial Public Class score_new
 
         '評分時顯示的分數
         score = (line_total_stroke_count - line_total_error_count * ExamArgs.TestRates) / para2 / ex_time * 60
-        Dim errornum As Integer = line_total_stroke_count - (line_total_error_count * ExamArgs.TestRates)
+        Dim rightnum As Integer = line_total_stroke_count - (line_total_error_count * ExamArgs.TestRates)
         Dim iScreen As Double
 
         iScreen = line_total_error_count / line_total_stroke_count * 100
@@ -467,7 +467,7 @@ L1:
                 ' UseExamTime is in seconds and is written as minutes and seconds: 125 gives 2分5秒.
                 ' TestDate uses the current culture's date format, not the fixed pattern used for
                 ' the other tables.
-                cmd.CommandText = "Insert into TempScore(ID,StuName,ClassName,ClassNum,Topic,Tno,Keyin,UseTime,TotalChr,RightChr,ErrChr,ErrPercen,Average,TestDate,LocalHostName) Values (?,?,?,?,?,?,'" & "ENG" & "','" & CInt(Math.Floor(ExamArgs.UseExamTime / 60)) & "分" & ExamArgs.UseExamTime Mod 60 & "秒'," & line_total_stroke_count & "," & errornum & "," & line_total_error_count & "," & Err3 & "," & Score3 & ",'" & Date.Now.ToString & "','" & My.Computer.Name & "')"
+                cmd.CommandText = "Insert into TempScore(ID,StuName,ClassName,ClassNum,Topic,Tno,Keyin,UseTime,TotalChr,RightChr,ErrChr,ErrPercen,Average,TestDate,LocalHostName) Values (?,?,?,?,?,?,'" & "ENG" & "','" & CInt(Math.Floor(ExamArgs.UseExamTime / 60)) & "分" & ExamArgs.UseExamTime Mod 60 & "秒'," & line_total_stroke_count & "," & rightnum & "," & line_total_error_count & "," & Err3 & "," & Score3 & ",'" & Date.Now.ToString & "','" & My.Computer.Name & "')"
                 cmd.Parameters.Clear()
                 cmd.Parameters.AddWithValue("@ID", ExamArgs.UserID & "")
                 cmd.Parameters.AddWithValue("@StuName", ExamArgs.UserName & "")
