@@ -678,11 +678,11 @@ Partial Public Class score_new
 
                 End Try
 
-                Dim oooo As DataRow() = dtCompare.Select("stu_line_number=" & dr_student_line_compare_is_zero(l0)("line_number") & " and ans_line_number <=" & dr_stu + 5 & " and ex_num=" & p)
-                Dim ij As Integer = oooo.Max(Function(x) x("word_corrects"))
+                Dim dr_compare_near As DataRow() = dtCompare.Select("stu_line_number=" & dr_student_line_compare_is_zero(l0)("line_number") & " and ans_line_number <=" & dr_stu + 5 & " and ex_num=" & p)
+                Dim max_corrects As Integer = dr_compare_near.Max(Function(x) x("word_corrects"))
 
                 ' Takes the first compare row with the best count for this student line.
-                Dim dr_compare_is_max As DataRow() = dtCompare.Select("stu_line_number=" & dr_student_line_compare_is_zero(l0)("line_number") & " and word_corrects=" & ij & " and ex_num=" & p)
+                Dim dr_compare_is_max As DataRow() = dtCompare.Select("stu_line_number=" & dr_student_line_compare_is_zero(l0)("line_number") & " and word_corrects=" & max_corrects & " and ex_num=" & p)
                 Dim ans_rows As DataRow() = dtAnswer.Select("line_number=" & dr_compare_is_max(0)("ans_line_number"))
                 If ans_rows.Length > 0 Then
                     ' Links only when that answer line is still free. Otherwise the student
