@@ -180,17 +180,17 @@ Partial Public Class score_new
                                 End If
 
                             Else
-                                If CInt(drB(0)("line_strikes").ToString) > CInt(myview.Item(i)("line_words").ToString.Trim.Length) + 1 Then
-                                    line_total_stroke_count = line_total_stroke_count + CInt(myview.Item(i)("line_words").ToString.Trim.Length) + 1
-                                    abline = "Linestroke:" & CInt(myview.Item(i)("line_words").ToString.Trim.Length + 1) & "    " & "Allstroke:" & line_total_stroke_count
+                                If CInt(drB(0)("line_strikes").ToString) > myview.Item(i)("line_words").ToString.Trim.Length + 1 Then
+                                    line_total_stroke_count = line_total_stroke_count + myview.Item(i)("line_words").ToString.Trim.Length + 1
+                                    abline = "Linestroke:" & myview.Item(i)("line_words").ToString.Trim.Length + 1 & "    " & "Allstroke:" & line_total_stroke_count
                                 Else
                                     line_total_stroke_count = line_total_stroke_count + CInt(drB(0)("line_strikes").ToString)
                                     abline = "Linestroke:" & CInt(drB(0)("line_strikes").ToString) & "    " & "Allstroke:" & line_total_stroke_count
                                 End If
                             End If
                         Else
-                            line_total_stroke_count = line_total_stroke_count + CInt(myview.Item(i)("line_words").ToString.Trim.Length) + 1
-                            abline = "Linestroke:" & CInt(myview.Item(i)("line_words").ToString.Trim.Length + 1) & "    " & "Allstroke:" & line_total_stroke_count
+                            line_total_stroke_count = line_total_stroke_count + myview.Item(i)("line_words").ToString.Trim.Length + 1
+                            abline = "Linestroke:" & myview.Item(i)("line_words").ToString.Trim.Length + 1 & "    " & "Allstroke:" & line_total_stroke_count
                         End If
 
                         myview1.Sort = "line_number asc"
@@ -288,11 +288,11 @@ Partial Public Class score_new
         '把2分離的分數儲存起來
         If p = 1 Then
             '無條件進位
-            Score1 = Math.Ceiling(score).ToString
+            Score1 = Math.Ceiling(score)
             Err1 = 0
         ElseIf p = 2 Then
             '無條件進位
-            Score2 = Math.Ceiling(score).ToString
+            Score2 = Math.Ceiling(score)
             Err2 = 0
         End If
         strWriter.WriteLine("FileName:" & student_file_name & ".scr")
