@@ -50,7 +50,7 @@ namespace KeyinWindow
             try
             {
                 //取得參數
-                string[] Paramenter = e.Args[0].Split(',');
+                string[] Parameter = e.Args[0].Split(',');
 
 
                 // 考場代號ExamPlaceNo, 試場號碼ExamNo, 考生身分證號碼UserID, 考生姓名UserName, 考生座位座號SeatNo, 
@@ -58,43 +58,43 @@ namespace KeyinWindow
                 // 試卷檔路徑ExamPaperLibPath, 存檔路徑SaveExamFilePath, 是否扣分Deduction
 
                 //考場代號
-                Model.ExamArgs.ExamPlaceNo = Paramenter[0];
+                Model.ExamArgs.ExamPlaceNo = Parameter[0];
 
                 //試場號碼
-                Model.ExamArgs.ExamNo = Paramenter[1];
+                Model.ExamArgs.ExamNo = Parameter[1];
 
                 //考生身分證號碼
-                Model.ExamArgs.UserID = Paramenter[2];
+                Model.ExamArgs.UserID = Parameter[2];
 
                 //考生姓名
-                Model.ExamArgs.UserName = Paramenter[3];
+                Model.ExamArgs.UserName = Parameter[3];
 
                 //考生章號
-                Model.ExamArgs.SeatNo = Paramenter[4];
+                Model.ExamArgs.SeatNo = Parameter[4];
 
                 //考試類別
-                Model.ExamArgs.ExamMode = Paramenter[5];
+                Model.ExamArgs.ExamMode = Parameter[5];
 
                 //考試模式
-                Model.ExamArgs.SoftVersion = Paramenter[6];
+                Model.ExamArgs.SoftVersion = Parameter[6];
 
                 //作答畫面類型
-                Model.ExamArgs.WindowMode = Paramenter[7];
+                Model.ExamArgs.WindowMode = Parameter[7];
 
                 //試題編號
-                Model.ExamArgs.ExamPaperNo = Paramenter[8];
+                Model.ExamArgs.ExamPaperNo = Parameter[8];
 
                 //考試時間
-                Model.ExamArgs.ExamTime = Paramenter[9];
+                Model.ExamArgs.ExamTime = Parameter[9];
 
                 //試卷檔路徑
-                Model.ExamArgs.ExamPaperLibPath = Paramenter[10];
+                Model.ExamArgs.ExamPaperLibPath = Parameter[10];
 
                 //存檔路徑
-                Model.ExamArgs.SaveExamFilePath = Paramenter[11];
+                Model.ExamArgs.SaveExamFilePath = Parameter[11];
 
                 //是否扣分
-                Model.ExamArgs.Deduction = Paramenter[12];
+                Model.ExamArgs.Deduction = Parameter[12];
 
                 //Offline 沒有此參數, 預設為 1
                 Model.ExamArgs.TestNo = "1";
