@@ -159,8 +159,8 @@ namespace KeyinWindow
                                         case "0"://默認為兩畫面取決端末機數量模式
                                         case "2":
                                             {
-                                                Views.Cht.Cht_Double duleCHN = new Views.Cht.Cht_Double();
-                                                duleCHN.ShowDialog();
+                                                Views.Cht.Cht_Double dualCHN = new Views.Cht.Cht_Double();
+                                                dualCHN.ShowDialog();
                                             }
                                             break;
 
@@ -199,8 +199,8 @@ namespace KeyinWindow
                                         case "0":
                                         case "2":
                                             {
-                                                Views.Cht.Cht_Double duleCHN = new Views.Cht.Cht_Double();
-                                                duleCHN.ShowDialog();
+                                                Views.Cht.Cht_Double dualCHN = new Views.Cht.Cht_Double();
+                                                dualCHN.ShowDialog();
                                             }
                                             break;
 
@@ -250,8 +250,8 @@ namespace KeyinWindow
 
                                             case "2":
                                                 {
-                                                    JPN.JPN_ExamForm duleCHN = new JPN.JPN_ExamForm();
-                                                    duleCHN.ShowDialog();
+                                                    JPN.JPN_ExamForm dualJPN = new JPN.JPN_ExamForm();
+                                                    dualJPN.ShowDialog();
                                                 }
                                                 break;
 
@@ -285,8 +285,8 @@ namespace KeyinWindow
 
                                             case "2":
                                                 {
-                                                    JPN.JPN_ExamForm duleCHN = new JPN.JPN_ExamForm();
-                                                    duleCHN.ShowDialog();
+                                                    JPN.JPN_ExamForm dualJPN = new JPN.JPN_ExamForm();
+                                                    dualJPN.ShowDialog();
                                                 }
                                                 break;
 
@@ -335,8 +335,8 @@ namespace KeyinWindow
 
                                             case "2":
                                                 {
-                                                    ENG.ENG_ExamForm duleENG = new ENG.ENG_ExamForm();
-                                                    duleENG.ShowDialog();
+                                                    ENG.ENG_ExamForm dualENG = new ENG.ENG_ExamForm();
+                                                    dualENG.ShowDialog();
                                                 }
                                                 break;
 
@@ -370,8 +370,8 @@ namespace KeyinWindow
 
                                             case "2":
                                                 {
-                                                    ENG.ENG_ExamForm duleENG = new ENG.ENG_ExamForm();
-                                                    duleENG.ShowDialog();
+                                                    ENG.ENG_ExamForm dualENG = new ENG.ENG_ExamForm();
+                                                    dualENG.ShowDialog();
                                                 }
                                                 break;
 
