@@ -408,13 +408,13 @@ namespace KeyinWindow.Model
         /// <summary>
         /// 拷貝截圖檔案
         /// </summary>
-        /// <param name="catogory">檔案來源路徑</param>
-        /// <param name="backupCatory">檔案目的路徑</param>
-        public static void CopyScrFiles(string catogory, string backupCatory)
+        /// <param name="sourcePath">檔案來源路徑</param>
+        /// <param name="targetPath">檔案目的路徑</param>
+        public static void CopyScrFiles(string sourcePath, string targetPath)
         {
             // Selects files whose names start with the first character of ExamPaperNo. An empty
             // ExamPaperNo makes Substring throw.
-            string[] Files = Directory.GetFiles(catogory, ExamArgs.ExamPaperNo.Substring(0, 1) + "*.*");
+            string[] Files = Directory.GetFiles(sourcePath, ExamArgs.ExamPaperNo.Substring(0, 1) + "*.*");
             foreach (string file in Files)
             {
                 // Screenshot files are copied only for test 2, and only the one named prefix +
@@ -423,9 +423,9 @@ namespace KeyinWindow.Model
                 {
                     if (ExamArgs.TestNo == "2" && Path.GetFileName(file) == ExamArgs.ExamPaperNo.Substring(0, 1) + "SCR" + ExamArgs.ExamIndex + ExamArgs.SeatNo)
                     {
-                        // backupCatory is concatenated directly, so it must end with a path
+                        // targetPath is concatenated directly, so it must end with a path
                         // separator.
-                        File.Copy(file, backupCatory + file.Substring(file.LastIndexOf(@"\") + 1), true);
+                        File.Copy(file, targetPath + file.Substring(file.LastIndexOf(@"\") + 1), true);
                     }
                 }
                 else if (ExamArgs.TestNo == "1")
@@ -436,7 +436,7 @@ namespace KeyinWindow.Model
                     // name ending in '-' throws.
                     if (subFile.Substring(subFile.LastIndexOf("-") + 1, 1) == "1")
                     {
-                        File.Copy(file, backupCatory + file.Substring(file.LastIndexOf(@"\") + 1), true);
+                        File.Copy(file, targetPath + file.Substring(file.LastIndexOf(@"\") + 1), true);
                     }
                 }
                 else if (ExamArgs.TestNo == "2")
@@ -444,7 +444,7 @@ namespace KeyinWindow.Model
                     string subFile2 = file.Substring(file.LastIndexOf(@"\") + 1);
                     if (subFile2.Substring(subFile2.LastIndexOf("-") + 1, 1) == "2")
                     {
-                        File.Copy(file, backupCatory + file.Substring(file.LastIndexOf(@"\") + 1), true);
+                        File.Copy(file, targetPath + file.Substring(file.LastIndexOf(@"\") + 1), true);
                     }
                 }
             }
