@@ -326,13 +326,13 @@ namespace KeyinWindow.Model
         {
             // Runs the upload on a thread-pool thread so the form keeps responding. An exception
             // thrown in DoWork arrives in RunWorkerCompleted as e.Error.
-            BackgroundWorker bgwJpnScore = new BackgroundWorker();
-            bgwJpnScore.DoWork += new DoWorkEventHandler(bgwJpnScore_DoWork);
-            bgwJpnScore.RunWorkerCompleted += new RunWorkerCompletedEventHandler(bgwSocket_RunWorkerCompleted);
-            bgwJpnScore.RunWorkerAsync();
+            BackgroundWorker bgwUploadScore = new BackgroundWorker();
+            bgwUploadScore.DoWork += new DoWorkEventHandler(bgwUploadScore_DoWork);
+            bgwUploadScore.RunWorkerCompleted += new RunWorkerCompletedEventHandler(bgwUploadScore_RunWorkerCompleted);
+            bgwUploadScore.RunWorkerAsync();
         }
 
-        private static void bgwJpnScore_DoWork(object sender, DoWorkEventArgs e)
+        private static void bgwUploadScore_DoWork(object sender, DoWorkEventArgs e)
         {
             try
             {
@@ -344,7 +344,7 @@ namespace KeyinWindow.Model
             }
         }
 
-        private static void bgwSocket_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
+        private static void bgwUploadScore_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
             if (e.Error != null)
                 MessageBox.Show("上傳測驗成績失敗！" + e.Error.Message, "error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
