@@ -274,15 +274,15 @@ namespace KeyinWindow.CHN
                 int listNo = Convert.ToInt32(liBparam[2]);
 
                 StringBuilder sb = new StringBuilder();
-                int StartVaule = 64;//開始位置
-                int EndVault = 2944;
+                int StartValue = 64;//開始位置
+                int EndValue = 2944;
                 // The first non-zero byte between offsets 5 and 64 marks where the records start;
                 // if none is found, records start at 64.
                 for (int i = 5; i <= 64; i++)
                 {
                     if (by[i] > 0)
                     {
-                        StartVaule = i;
+                        StartValue = i;
                         break;
                     }
                 }
@@ -291,7 +291,7 @@ namespace KeyinWindow.CHN
                 // 64; with LibCount 9 that is offsets up to 640.
                 if (listNo == 1)
                 {
-                    for (int i = StartVaule, s = (LibCount + 1) * 64; i <= s; i += 64)
+                    for (int i = StartValue, s = (LibCount + 1) * 64; i <= s; i += 64)
                     {
                         this.lib_examLib.Items.Add(this.CVL(Encoding.GetEncoding("big5").GetString(by, i, 64)));
                     }
@@ -302,19 +302,19 @@ namespace KeyinWindow.CHN
                     {
                         // The header byte at offset 2 gives a count of 64-byte blocks. For by[2] =
                         // 50 and a start of 10 this gives 3200 - 10 - 108 = 3082.
-                        EndVault = (by[2] * 64) - StartVaule - ((64 - StartVaule) * 2);
+                        EndValue = (by[2] * 64) - StartValue - ((64 - StartValue) * 2);
                     }
                     catch (Exception)
                     {
                         // Falls back to a fixed offset only when the header byte cannot be read; a
                         // computed offset past the data is not caught and still throws in the
                         // loop.
-                        EndVault = 2944;
+                        EndValue = 2944;
                     }
 
                     // Test 2 reads LibCount + 1 records of 64 bytes each, beginning at the
                     // computed offset.
-                    for (int i = EndVault, s = EndVault + LibCount * 64; i <= s; i += 64)
+                    for (int i = EndValue, s = EndValue + LibCount * 64; i <= s; i += 64)
                     {
                         this.lib_examLib.Items.Add(this.CVL(Encoding.GetEncoding("big5").GetString(by, i, 64)));
                     }
