@@ -120,7 +120,7 @@ namespace KeyinWindow.CHN
                 TextBox ExamArea = sender as TextBox;
                 try
                 {
-                    this.ChangeControllState(ExamArea.Handle, e);
+                    this.ChangeControlState(ExamArea.Handle, e);
                 }
                 catch (TypeLoadException)
                 {
@@ -216,7 +216,7 @@ namespace KeyinWindow.CHN
         #endregion
 
         #region 輸入半形空白算
-        public void ChangeControllState(IntPtr h, KeyEventArgs e)
+        public void ChangeControlState(IntPtr h, KeyEventArgs e)
         {
             ImeMode imeMode = ImeContext.GetImeMode(this.txt_examArea.Handle);
 
