@@ -257,21 +257,21 @@ namespace KeyinWindow.CHN
             String FilePath = string.Empty;
             if (ExamArgs.WindowMode != "0")//0:自訂練習
             {
-                string[] liBparam = exampaperno.Split('-');
+                string[] libParam = exampaperno.Split('-');
                 // The .LIB name is built from the first two dash-separated fields, so a paper
                 // number with fewer than three fields throws here or at the test number below.
-                FilePath = ExamArgs.ExamPaperLibPath + liBparam[0] + "-" + liBparam[1] + ".LIB";
+                FilePath = ExamArgs.ExamPaperLibPath + libParam[0] + "-" + libParam[1] + ".LIB";
                 // The whole file is read as Big5 text and re-encoded to Big5 bytes, so the offsets
                 // below count Big5 bytes, not characters.
                 StreamReader sr = new StreamReader(FilePath, Encoding.GetEncoding("big5"));
                 Byte[] by = Encoding.GetEncoding("big5").GetBytes(sr.ReadToEnd());
                 sr.Close();
 
-                ExamArgs.ExamPaperNo = liBparam[0] + "-" + liBparam[1];
-                this.lb_examPaperNo.Text = ExamArgs.ExamPaperNo + "-" + liBparam[2];
+                ExamArgs.ExamPaperNo = libParam[0] + "-" + libParam[1];
+                this.lb_examPaperNo.Text = ExamArgs.ExamPaperNo + "-" + libParam[2];
 
-                ExamArgs.TestNo = liBparam[2];
-                int listNo = Convert.ToInt32(liBparam[2]);
+                ExamArgs.TestNo = libParam[2];
+                int listNo = Convert.ToInt32(libParam[2]);
 
                 StringBuilder sb = new StringBuilder();
                 int StartValue = 64;//開始位置
