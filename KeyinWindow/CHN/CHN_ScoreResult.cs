@@ -19,8 +19,7 @@ namespace KeyinWindow.CHN
         {
             Rectangle RectScreen = Screen.PrimaryScreen.WorkingArea; //取得桌面尺寸
             this.Width = RectScreen.Width; //取得桌面寬度
-            Rectangle RectScreenX = Screen.PrimaryScreen.WorkingArea; //取得桌面尺寸
-            this.Height = RectScreenX.Height; //取得桌面高度
+            this.Height = RectScreen.Height; //取得桌面高度
             try
             {
                 if (ExamArgs.txt_ForeColor != "")
