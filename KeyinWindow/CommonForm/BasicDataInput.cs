@@ -282,9 +282,9 @@ namespace KeyinWindow.CommonForm
                     {
                         // On any drive except the program's own, papers must sit under
                         // "<drive><mode>GRP.BELVIFEN\LIB\", for example "D:\CHNGRP.BELVIFEN\LIB\".
-                        if (Directory.Exists(cbo.Text.ToString() + KeyinWindow.Model.ExamArgs.ExamMode + "GRP.BELVIFEN\\" + @"LIB\"))
+                        if (Directory.Exists(cbo.Text + KeyinWindow.Model.ExamArgs.ExamMode + "GRP.BELVIFEN\\" + @"LIB\"))
                         {
-                            KeyinWindow.Model.ExamArgs.ExamPaperLibPath = cbo.Text.ToString() + KeyinWindow.Model.ExamArgs.ExamMode + "GRP.BELVIFEN\\" + @"LIB\";
+                            KeyinWindow.Model.ExamArgs.ExamPaperLibPath = cbo.Text + KeyinWindow.Model.ExamArgs.ExamMode + "GRP.BELVIFEN\\" + @"LIB\";
                             SetExamPaperNoList();
                             txt_message.Text = "請選擇試卷！";
                         }
@@ -438,7 +438,7 @@ namespace KeyinWindow.CommonForm
                 // Uses dinfo.Name, so a single letter "D" still gives "D:\Ans.belvifen\".
                 ExamArgs.BackupSaveExamFilePath = dinfo.Name + @"Ans.belvifen\";
                 lab_SaveDir.Text = ExamArgs.BackupSaveExamFilePath;
-                if (!string.IsNullOrEmpty(this.txt_TestTime.Text.ToString()))
+                if (!string.IsNullOrEmpty(this.txt_TestTime.Text))
                 {
                     Btn_Test1.Enabled = true;
                     txt_message.Text = "點按下列按鈕進行測驗！";
