@@ -87,15 +87,13 @@ namespace KeyinWindow.CommonForm
                             // times 60 gives seconds, so "30" becomes 1800. A line shorter than 12
                             // characters or a non-numeric pair throws, and nothing in Load catches
                             // it.
-                            int chnUsetime = Convert.ToInt32(line.Substring(10, 2)) * 60;
-                            ExamArgs.ExamUseTime = chnUsetime.ToString();
+                            ExamArgs.ExamUseTime = (Convert.ToInt32(line.Substring(10, 2)) * 60).ToString();
                             break;
                         case "JPN":
                             line = JpnIniLibDecrypt.GetIniData(ExamArgs.ExamPaperLibPath + ExamArgs.ExamPaperNo + ".ini");
                             // The JPN ini text comes back already decoded, and its minutes sit one
                             // character later, at 11–12, than in the CHN layout.
-                            int jpnUsetime = Convert.ToInt32(line.Substring(11, 2)) * 60;
-                            ExamArgs.ExamUseTime = jpnUsetime.ToString();
+                            ExamArgs.ExamUseTime = (Convert.ToInt32(line.Substring(11, 2)) * 60).ToString();
                             break;
                         case "NUM":
                         case "ENG":
