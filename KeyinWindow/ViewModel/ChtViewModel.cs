@@ -419,8 +419,7 @@ namespace KeyinWindow.ViewModel {
             //將取出當行的行數後，使用switch來區分位置，根據位置加重的需要進行相關的操作
             TextBox b = null;
             // Matches the exact runtime type name, so a derived event-args type leaves b null.
-            var E = e.GetType();
-            switch (E.Name) {
+            switch (e.GetType().Name) {
                 case "KeyEventArgs":
                     b = ((KeyEventArgs)e).OriginalSource as TextBox;
                     break;
