@@ -270,27 +270,27 @@ namespace KeyinWindow.CommonForm
         #region 開始練習
         public virtual void btn_startTrain_Click(object sender, EventArgs e)
         {
-            int erroCount = 0;
+            int errorCount = 0;
             if (ExamArgs.WindowMode == "1" || ExamArgs.WindowMode == "2")
             {
                 int seatTest;
                 if (this.txt_seatNo.Text.Trim().Length == 0)
                 {
-                    erroCount += 1;
+                    errorCount += 1;
                     MessageBox.Show("請填寫座號！");
                 }
                 else if (!int.TryParse(this.txt_seatNo.Text.Trim(), out seatTest))
                 {
-                    erroCount += 1;
+                    errorCount += 1;
                     MessageBox.Show("座號請填寫數字！");
                 }
                 if (this.txt_userName.Text.Trim().Length == 0)
                 {
-                    erroCount += 1;
+                    errorCount += 1;
                     MessageBox.Show("請填寫姓名！");
                 }
             }
-            if (erroCount > 0)
+            if (errorCount > 0)
             {
                 return;
             }

@@ -633,10 +633,10 @@ namespace KeyinWindow.ViewModel {
         /// The seat must parse as an Int32, so "07" passes and "A1" fails.
         /// </summary>
         private void StartExamEvent() {
-            int erroCount = 0;
+            int errorCount = 0;
             if (ExamArgs.WindowMode == "1" || ExamArgs.WindowMode == "2") {
                 if (TrainSeatNo.Trim().Length == 0) {
-                    erroCount += 1;
+                    errorCount += 1;
                     MessageBox.Show("請填寫座號！");
                 }
                 else {
@@ -645,16 +645,16 @@ namespace KeyinWindow.ViewModel {
                     }
                     catch (Exception) {
 
-                        erroCount += 1;
+                        errorCount += 1;
                         MessageBox.Show("座號請填寫數字！");
                     }
                 }
                 if (TrainUserName.Trim().Length == 0) {
-                    erroCount += 1;
+                    errorCount += 1;
                     MessageBox.Show("請填寫姓名！");
                 }
             }
-            if (erroCount == 0) {
+            if (errorCount == 0) {
                 // A positive countdown counts as a chosen time.
                 if (timescountdown > 0) {
                     if (ExamPaperContent != null) {
