@@ -620,7 +620,7 @@ namespace KeyinWindow.ViewModel {
         /// 點擊題庫練習時的介面設置
         /// </summary>
         private void TrainUIControl() {
-            IsEnableTranUserName = false;
+            IsEnableTrainUserName = false;
             IsEnableTrainSeatNo = false;
             IsEnableExamArea = true;
             IsEnableStartExam = false;

@@ -35,7 +35,7 @@ namespace KeyinWindow.ViewModel
         private int _ListBoxIndex;
         private bool _IsEnableExamArea = true;
         private bool _IsEnableEndExamBtn = true;
-        private bool _IsEnableTranUserName = true;
+        private bool _IsEnableTrainUserName = true;
         private bool _IsEnableTrainSeatNo = true;
         private bool _IsEnableStartExam = true;
         private bool _IsEnableTotalExamTime = true;
@@ -106,10 +106,10 @@ namespace KeyinWindow.ViewModel
             set { _IsEnableEndExamBtn = value; RaisePropertyChanged(() => IsEnableEndExamBtn); }
         }
 
-        public bool IsEnableTranUserName
+        public bool IsEnableTrainUserName
         {
-            get { return _IsEnableTranUserName; }
-            set { _IsEnableTranUserName = value; RaisePropertyChanged(() => IsEnableTranUserName); }
+            get { return _IsEnableTrainUserName; }
+            set { _IsEnableTrainUserName = value; RaisePropertyChanged(() => IsEnableTrainUserName); }
         }
 
         public bool IsEnableTrainSeatNo
