@@ -613,7 +613,7 @@ namespace KeyinWindow.ViewModel {
             TimesCountdown = string.Format("{0} 分 {1} 秒", (timescountdown / 60), (timescountdown % 60));
             TotalExamTime = TimesCountdown;
             DisableCloseButton(e);
-            InitWpfTimmer(1);
+            InitWpfTimer(1);
         }
 
         /// <summary>

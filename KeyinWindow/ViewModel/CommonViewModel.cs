@@ -141,7 +141,7 @@ namespace KeyinWindow.ViewModel
         /// TimesCountdown and adds it to ExamArgs.ExamUseTime (the time the scorer is told); at zero
         /// the timer stops and the test ends.
         /// </summary>
-        protected void InitWpfTimmer(int seconds)
+        protected void InitWpfTimer(int seconds)
         {
             ExamArgs.ExamUseTime = "0";
             dispatcherTimer = new DispatcherTimer();
