@@ -347,20 +347,20 @@ namespace KeyinWindow.ViewModel {
         /// Substring throw, and an empty line gives an empty string.
         /// </summary>
         private string CusFileDecrypt(string str) {
-            int ext1 = 1;
-            char[] ext2 = new char[20];
-            double dt1 = 0;
-            string temp = string.Empty;
+            int position = 1;
+            char[] field = new char[20];
+            double code = 0;
+            string result = string.Empty;
             for (int i = 0; i < str.Length; i += 20) {
-                ext2 = str.Substring(i, 20).ToCharArray();
-                dt1 = System.Convert.ToDouble(new string(ext2));
-                dt1 = dt1 / 0.15831564879 * 18.1897345715 / 0.894487964315768 / ext1;
+                field = str.Substring(i, 20).ToCharArray();
+                code = System.Convert.ToDouble(new string(field));
+                code = code / 0.15831564879 * 18.1897345715 / 0.894487964315768 / position;
                 // Convert.ToInt32 rounds to the nearest integer, ties to even.
-                temp += Chr(System.Convert.ToInt32(dt1));
-                ext1++;
+                result += Chr(System.Convert.ToInt32(code));
+                position++;
             }
 
-            return temp;
+            return result;
         }
         #region VB Function
 
