@@ -676,12 +676,12 @@ namespace KeyinWindow.ViewModel
             int length = strChinese.Length;
             int k = 0;
 
-            int strValueLow = Convert.ToInt32("9fff", 16);
-            int strValueHigh = Convert.ToInt32("4e00", 16);
+            int strValueHigh = Convert.ToInt32("9fff", 16);
+            int strValueLow = Convert.ToInt32("4e00", 16);
             for (int i = 0; i < length; i++)
             {
                 k = Convert.ToInt32(Convert.ToChar(strChinese.Substring(i, 1)));
-                if (k >= strValueHigh && k < strValueLow)
+                if (k >= strValueLow && k < strValueHigh)
                 {
                     IsChinese = true;
                     break;
