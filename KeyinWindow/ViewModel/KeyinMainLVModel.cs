@@ -346,7 +346,7 @@ namespace KeyinWindow.ViewModel
         /// <summary>
         /// 備份磁碟機集合
         /// </summary>
-        public System.Collections.IEnumerable BackDiskItems
+        public System.Collections.IEnumerable BackupDiskItems
         {
             get
             {
